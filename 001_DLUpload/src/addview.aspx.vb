@@ -30,6 +30,8 @@ Public Class frameView : Inherits System.Web.UI.Page
 
         Device = Request.QueryString("device")
         Manufact = Request.QueryString("manufact")
+        strDevice = Device
+        strManuf = Manufact
         If Device <> "" Then
             Session("device") = Device
         End If

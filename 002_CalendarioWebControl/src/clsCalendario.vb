@@ -10,12 +10,12 @@ Public Class clsCalendarioDadosItem
 
 
     Public Sub New()
-        ViewState("RowDado") = Nothing
+        ViewState("DadoItem") = Nothing
     End Sub
 
 
     Public Sub New(ByRef row As System.Data.DataRow)
-        ViewState("RowDado") = row
+        ViewState("DadoItem") = row
     End Sub
 
 

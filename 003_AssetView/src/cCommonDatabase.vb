@@ -14,7 +14,7 @@ Imports av = AVTerminal
 Public Class cCommonDatabase
     Private objTrace As av.IPageCommunicationClass 'var to Trace Component
     Const FileUDL As String = "AssetView.udl"
-    Private connStr As String = "Initial Catalog=AssetView;Data Source=dbserver.example\ASSETVIEW;Password=YOUR_PASSWORD;Persist Security Info=True;User ID=sa;"
+    Private connStr As String = System.Configuration.ConfigurationSettings.AppSettings("connStr")
     Private myCI As New System.Globalization.CultureInfo("pt-BR", True)
     Private cn As SqlConnection
     Private cor As av.enumColors

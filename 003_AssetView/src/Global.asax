@@ -1,0 +1,1 @@
+<%@ Application Inherits="AssetView.Global" Language="VB" %>
