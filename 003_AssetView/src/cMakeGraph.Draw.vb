@@ -27,18 +27,18 @@ Partial Public Class cMakeGraph
         Using bmp As Bitmap = fStartImage(strSessionID, iTypeGraph, iMaxValue, iStep, bOverlay), g As Graphics = Graphics.FromImage(bmp)
             g.SetClip(rPlot)
             For i As Integer = 0 To UBound(aSeries)
-                Dim oPen As New Pen(aColors((i + If(bOverlay, 1, 0)) Mod aColors.Length), 2)
                 Dim aValues() As String = Split("" & aSeries(i), ";")
                 Dim pLast As PointF, bLast As Boolean = False, dValue As Double
-                For j As Integer = 0 To UBound(aValues)
-                    If Double.TryParse(aValues(j), NumberStyles.Float, CultureInfo.InvariantCulture, dValue) Then
-                        Dim p As New PointF(rPlot.Left + j * fX, fY(dValue, iMaxValue))
-                        g.DrawEllipse(oPen, p.X - 2, p.Y - 2, 4, 4)
-                        If bLast Then g.DrawLine(oPen, pLast, p)
-                        pLast = p : bLast = True
-                    End If
-                Next
-                oPen.Dispose()
+                Using oPen As New Pen(aColors((i + If(bOverlay, 1, 0)) Mod aColors.Length), 2)
+                    For j As Integer = 0 To UBound(aValues)
+                        If Double.TryParse(aValues(j), NumberStyles.Float, CultureInfo.InvariantCulture, dValue) Then
+                            Dim p As New PointF(rPlot.Left + j * fX, fY(dValue, iMaxValue))
+                            g.DrawEllipse(oPen, p.X - 2, p.Y - 2, 4, 4)
+                            If bLast Then g.DrawLine(oPen, pLast, p)
+                            pLast = p : bLast = True
+                        End If
+                    Next
+                End Using
             Next
             bmp.Save(fGraphFile(strSessionID), ImageFormat.Gif)
         End Using
@@ -76,7 +76,7 @@ Partial Public Class cMakeGraph
     ''' </summary>
     Private Function fStartImage(ByVal strSessionID As String, ByVal iTypeGraph As Integer, ByVal iMaxValue As Integer, ByVal iStep As Integer, ByVal bOverlay As Boolean) As Bitmap
         Dim bmp As New Bitmap(500, 340)
-        Using g As Graphics = Graphics.FromImage(bmp), oFont As New Font(FontFamily.GenericSansSerif, 8)
+        Using g As Graphics = Graphics.FromImage(bmp), oFont As New Font(FontFamily.GenericSansSerif, 8), oBold As New Font(oFont, FontStyle.Bold)
             If bOverlay AndAlso IO.File.Exists(fGraphFile(strSessionID)) Then
                 ' Read through memory so the file stays free for the save that follows.
                 Using oOld As Image = Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(fGraphFile(strSessionID))))
@@ -85,7 +85,7 @@ Partial Public Class cMakeGraph
                 Return bmp
             End If
             g.Clear(Color.White)
-            g.DrawString(aTitles(iTypeGraph), New Font(oFont, FontStyle.Bold), Brushes.Black, rPlot.Left, 8)
+            g.DrawString(aTitles(iTypeGraph), oBold, Brushes.Black, rPlot.Left, 8)
             For iValue As Integer = 0 To iMaxValue Step iStep
                 Dim x As Single = rPlot.Left + rPlot.Width * iValue / iMaxValue
                 g.DrawLine(Pens.LightGray, rPlot.Left, fY(iValue, iMaxValue), rPlot.Right, fY(iValue, iMaxValue))

@@ -6,36 +6,37 @@ Imports System.Net.Http
 Imports System.Text.RegularExpressions
 Imports AssetView
 
-' The valve tests of cMakeGraph on the OPC and SQL Server stand-ins. ComparesTwoStoredGraphs needs
-' AssetView served at http://localhost/AssetView/.
+' cMakeGraph's valve tests on the OPC and SQL Server stand-ins; ComparesTwoStoredGraphs needs AssetView
+' served at http://localhost/AssetView/.
 Public Class GraphTests
     ' Made once per run: Dev has AO and TRD blocks, Dev & "H" is a HART device, Dev & "N" has no block.
-    Private Shared ReadOnly Dev As String = "GT" & Now.Ticks
-    Private Const Rampa As String = "0;10;20;30;40;50;60;70;80;90;100"
-    Private Const Url As String = "http://localhost/AssetView/zalmerenGraf/Default.aspx"
+    Private Shared ReadOnly Dev As String = "GT" & Now.Ticks, Base As String = AppDomain.CurrentDomain.BaseDirectory
+    Private Const Rampa As String = "0;10;20;30;40;50;60;70;80;90;100", Url As String = "http://localhost/AssetView/zalmerenGraf/Default.aspx"
 
     Shared Sub New()
-        ' Under Mono xunit's BaseDirectory has no "/" at its end, and the code joins "zalmerenGraf/" to
-        ' it as it is: put the placeholder where the code looks.
-        Directory.CreateDirectory(Path.GetDirectoryName(Gif("images/default_graph")))
-        If Not File.Exists(Gif("images/default_graph")) Then File.Copy(AppDomain.CurrentDomain.BaseDirectory & "/zalmerenGraf/images/default_graph.gif", Gif("images/default_graph"))
+        ' Under Mono xunit's BaseDirectory has no "/" at its end and the code adds "zalmerenGraf/" to it
+        ' as it is: the placeholder goes where the code looks.
+        Directory.CreateDirectory(Base & "zalmerenGraf/images")
+        If Not File.Exists(Gif("images/default_graph")) Then File.Copy(Base & "/zalmerenGraf/images/default_graph.gif", Gif("images/default_graph"))
         Using cn As New SqlConnection(System.Configuration.ConfigurationManager.AppSettings("connStr"))
             cn.Open()
             Dim d As Integer = Val("" & New SqlCommand("select max(codDevice) from Devices", cn).ExecuteScalar()) + 1
             Dim b As Integer = Val("" & New SqlCommand("select max(CodBlock) from Blocks", cn).ExecuteScalar()) + 1
+            Const Bloco = "insert into Blocks (CodBlock, codDevice, Mnemonic, BlockTag, CodHIRTBlock) values (cast(@p0 as int), cast(@p1 as int), @p2, @p3, cast(@p4 as int))"
             Sql(cn, "insert into Devices (codDevice, DeviceID) values (cast(@p0 as int), @p1)", d, Dev)
             Sql(cn, "insert into Devices (codDevice, DeviceID) values (cast(@p0 as int), @p1)", d + 1, Dev & "N")
-            Sql(cn, "insert into Blocks (CodBlock, codDevice, Mnemonic, BlockTag) values (cast(@p0 as int), cast(@p1 as int), 'AO', @p2)", b, d, Dev & "-AO")
-            Sql(cn, "insert into Blocks (CodBlock, codDevice, Mnemonic, BlockTag) values (cast(@p0 as int), cast(@p1 as int), 'TRD', @p2)", b + 1, d, Dev & "-TRD")
-            Sql(cn, "insert into Blocks (CodBlock, codDevice, Mnemonic, BlockTag) values (cast(@p0 as int), cast(@p1 as int), 'HIRT', @p2)", b + 2, d + 2, Dev & "-HIRT")
-            Sql(cn, "insert into Blocks (CodBlock, codDevice, Mnemonic, BlockTag, CodHIRTBlock) values (cast(@p0 as int), cast(@p1 as int), 'HVT', @p2, cast(@p3 as int))", b + 3, d + 2, Dev & "-HVT", b + 2)
+            Sql(cn, Bloco, b, d, "AO", Dev & "-AO", Nothing)
+            Sql(cn, Bloco, b + 1, d, "TRD", Dev & "-TRD", Nothing)
+            Sql(cn, Bloco, b + 2, d + 2, "HIRT", Dev & "-HIRT", Nothing)
+            Sql(cn, Bloco, b + 3, d + 2, "HVT", Dev & "-HVT", b + 2)
             Sql(cn, "insert into hart (CodBlock, DeviceID, DeviceTag) values (cast(@p0 as int), @p1, 'FY-H')", b + 2, Dev & "H")
         End Using
     End Sub
 
+    ' The SQL Server stand-in takes text parameters only.
     Private Shared Sub Sql(cn As SqlConnection, texto As String, ParamArray v() As Object)
         Dim cmd As New SqlCommand(texto, cn)
-        For i = 0 To v.Length - 1 : cmd.Parameters.AddWithValue("@p" & i, CStr(v(i))) : Next
+        For i = 0 To v.Length - 1 : cmd.Parameters.AddWithValue("@p" & i, If(v(i) Is Nothing, DBNull.Value, CObj(CStr(v(i))))) : Next
         cmd.ExecuteNonQuery()
     End Sub
 
@@ -46,7 +47,7 @@ Public Class GraphTests
     End Sub
 
     Private Shared Function Gif(sid As String) As String
-        Return AppDomain.CurrentDomain.BaseDirectory & "zalmerenGraf/" & sid & ".gif"
+        Return Base & "zalmerenGraf/" & sid & ".gif"
     End Function
 
     Private Shared Function Linhas(tipo As Integer) As Integer
@@ -54,55 +55,57 @@ Public Class GraphTests
         Return If(t Is Nothing, 0, t.Rows.Count)
     End Function
 
-    ' Runs one valve test, checks it drew over the placeholder and stored one graph of its type, and
-    ' returns that graph's four series.
-    Private Shared Function Stored(tipo As Integer, teste As Func(Of cMakeGraph, Boolean), Optional hart As Boolean = False) As String()
+    Private Shared Sub Desenhou()
+        Assert.NotEqual(File.ReadAllBytes(Gif("images/default_graph")), File.ReadAllBytes(Gif("gt")))
+    End Sub
+
+    ' Runs one valve test, checks it drew and stored one graph of its type, and returns that graph.
+    Private Shared Function Stored(tipo As Integer, teste As Func(Of cMakeGraph, Boolean), Optional hart As Boolean = False) As DataRow
         Dim antes = Linhas(tipo)
         Assert.True(teste(New cMakeGraph With {.isHart = hart}))
-        Assert.NotEqual(File.ReadAllBytes(Gif("images/default_graph")), File.ReadAllBytes(Gif("gt")))
+        Desenhou()
         Dim t = New cCommonDatabase().fGetInformationOfGraphs(tipo)
         Assert.Equal(antes + 1, t.Rows.Count)
-        Dim r = t.Select("", "idGrafico desc")(0)
-        Return New String() {r("svalues"), r("svalues1"), r("svalues2"), r("svalues3")}
+        Return t.Select("", "idGrafico desc")(0)
     End Function
 
     <Fact> Public Sub CharacterizationFollowsTheRamp()
-        Assert.Equal(Rampa, Stored(1, Function(g) g.fCharacterization(Dev, 0, "gt"))(0))
+        Assert.Equal(Rampa, Stored(1, Function(g) g.fCharacterization(Dev, 0, "gt"))("svalues"))
     End Sub
 
     <Fact> Public Sub StepResponseSamplesForTwoMinutes()
         Ajusta(Dev & "-AO.OUT.VALUE", "40")
         Dim s = Stored(2, Function(g) g.fStepResponse(Dev, 10, "gt"))
-        Assert.InRange(Split(s(0), ";").Length, 11, 13)
-        Assert.Equal(s(0), s(1))
-        Assert.Equal("40", Split(s(0), ";")(0))
+        Assert.InRange(Split(s("svalues"), ";").Length, 11, 13)
+        Assert.Equal(s("svalues"), s("svalues1"))
+        Assert.Equal("40", Split(s("svalues"), ";")(0))
     End Sub
 
     <Fact> Public Sub ValveSignatureStoresTheThreeSensors()
         Ajusta(Dev & "-TRD.SENSOR_PRESS_IN.VALUE", "3")
         Dim s = Stored(3, Function(g) g.fValveSignature(Dev, 0, "gt"))
-        Assert.Equal(22, Split(s(0), ";").Length)
-        Assert.Equal(String.Join(";", Enumerable.Repeat("3", 22)), s(2))
+        Assert.Equal(22, Split(s("svalues"), ";").Length)
+        Assert.Equal(String.Join(";", Enumerable.Repeat("3", 22)), s("svalues2"))
     End Sub
 
     <Fact> Public Sub HysteresisGoesUpAndDown()
-        Assert.Equal(Rampa & ";100;90;80;70;60;50;40;30;20;10;0", Stored(4, Function(g) g.fHysteresis(Dev, 0, "gt"))(0))
+        Assert.Equal(Rampa & ";100;90;80;70;60;50;40;30;20;10;0", Stored(4, Function(g) g.fHysteresis(Dev, 0, "gt"))("svalues"))
     End Sub
 
     <Fact> Public Sub TravelDeviationOnlyDraws()
         Dim antes = Linhas(5)
         Assert.True(New cMakeGraph().fTravelDeviation(Dev, 0, "gt"))
-        Assert.NotEqual(File.ReadAllBytes(Gif("images/default_graph")), File.ReadAllBytes(Gif("gt")))
+        Desenhou()
         Assert.Equal(antes, Linhas(5))
     End Sub
 
     <Fact> Public Sub TrendSamplesTheHartValues()
         Ajusta(Dev & "-HIRT.PV_VAL.VALUE", "37")
-        Assert.Equal(String.Join(";", Enumerable.Repeat("37", 11)), Stored(6, Function(g) g.fTrend(Dev & "H", 0, "gt"), True)(1))
+        Assert.Equal(String.Join(";", Enumerable.Repeat("37", 11)), Stored(6, Function(g) g.fTrend(Dev & "H", 0, "gt"), True)("svalues1"))
     End Sub
 
     <Fact> Public Sub AsFoundAsLeftStoresTheSteps()
-        Assert.Equal(Rampa, Stored(7, Function(g) g.fAsFoundAsLeft(Dev, 0, "gt"))(0))
+        Assert.Equal(Rampa, Stored(7, Function(g) g.fAsFoundAsLeft(Dev, 0, "gt"))("svalues"))
     End Sub
 
     <Fact> Public Sub FailsWithoutAOBlockOrHart()
@@ -139,7 +142,7 @@ Public Class GraphTests
     End Sub
 
     <Fact> Public Sub DeleteFileGraphStaysInTheApplicationFolder()
-        Dim dentro = AppDomain.CurrentDomain.BaseDirectory & "/zalmerenGraf/x.gif", fora = AppDomain.CurrentDomain.BaseDirectory & "/../x.gif"
+        Dim dentro = Base & "/zalmerenGraf/x.gif", fora = Base & "/../x.gif"
         File.WriteAllText(dentro, "") : File.WriteAllText(fora, "")
         Dim g As New cMakeGraph
         g.sDeleteFileGraph("/zalmerenGraf/x.gif") : g.sDeleteFileGraph("..\x.gif") : g.sDeleteFileGraph("/../x.gif")
