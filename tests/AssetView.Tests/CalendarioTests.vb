@@ -34,20 +34,26 @@ Public Class CalendarioTests
     End Function
 
     <Fact> Public Sub MarksDaysWithRowsOneTemplatePerRow()
-        Dim html = Render(Tabela(#3/5/2024#, "A", #3/5/2024#, "B"))
-        Assert.Contains("<td class=""com"" align=""center"" style=""width:14%;"">5[A][B]</td>", html)
-        Assert.Contains("<td class=""sem"" align=""center"" style=""width:14%;"">6[-]</td>", html)
+        EmOutroDominio(Sub()
+                           Dim html = Render(Tabela(#3/5/2024#, "A", #3/5/2024#, "B"))
+                           Assert.Contains("<td class=""com"" align=""center"" style=""width:14%;"">5[A][B]</td>", html)
+                           Assert.Contains("<td class=""sem"" align=""center"" style=""width:14%;"">6[-]</td>", html)
+                       End Sub)
     End Sub
 
     <Fact> Public Sub TimeOfDayStaysOnItsDayMidnightGoesToTheNext()
-        Dim html = Render(Tabela(#3/14/2024 2:30:00 PM#, "C", #3/15/2024#, "D"))
-        Assert.Contains(">14[C]</td>", html)
-        Assert.Contains(">15[D]</td>", html)
+        EmOutroDominio(Sub()
+                           Dim html = Render(Tabela(#3/14/2024 2:30:00 PM#, "C", #3/15/2024#, "D"))
+                           Assert.Contains(">14[C]</td>", html)
+                           Assert.Contains(">15[D]</td>", html)
+                       End Sub)
     End Sub
 
     <Fact> Public Sub ColumnNameWithoutDataSourceThrowsOnRender()
-        Dim ex = Assert.Throws(Of Exception)(Sub() Render(Nothing))
-        Assert.Equal("Um erro foi encontrado no DataSource. Por favor verifique a propriedade DataSource!", ex.Message)
+        EmOutroDominio(Sub()
+                           Dim ex = Assert.Throws(Of Exception)(Sub() Render(Nothing))
+                           Assert.Equal("Um erro foi encontrado no DataSource. Por favor verifique a propriedade DataSource!", ex.Message)
+                       End Sub)
     End Sub
 
     <Fact> Public Sub NothingAsDataSourceThrows()

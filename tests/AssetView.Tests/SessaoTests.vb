@@ -4,17 +4,6 @@ Imports AssetView
 
 ' Needs the ASP session stand-in (stubs/AspSession) served at http://localhost/AssetView/ on port 80.
 Public Class SessaoTests
-    ' Building an HttpContext starts ASP.NET's configuration in the process, after which Mono gives the
-    ' other tests an empty AppSettings; so each test here runs in an AppDomain of its own.
-    Private Shared Sub EmOutroDominio(ByVal corpo As CrossAppDomainDelegate)
-        Dim dominio = AppDomain.CreateDomain("Sessao", Nothing, AppDomain.CurrentDomain.SetupInformation)
-        Try
-            dominio.DoCallBack(corpo)
-        Finally
-            AppDomain.Unload(dominio)
-        End Try
-    End Sub
-
     Private Shared Function Conversor(ParamArray cookies() As HttpCookie) As clsConversorSessao
         Dim req As New HttpRequest("", "http://localhost/AssetView/m_maintenance_schedulesearchresult.aspx", "")
         For Each c In cookies : req.Cookies.Add(c) : Next
