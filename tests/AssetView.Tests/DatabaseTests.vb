@@ -1,17 +1,7 @@
-Imports System.Data.SqlClient
 Imports AssetView
 
 ' cCommonDatabase against the SQL Server stand-in, which run-tests.sh starts.
 Public Class DatabaseTests
-
-    Private Shared Sub Executa(texto As String, ParamArray valores() As Object)
-        Using cn As New SqlConnection(System.Configuration.ConfigurationManager.AppSettings("connStr"))
-            cn.Open()
-            Dim cmd As New SqlCommand(texto, cn)
-            For i = 0 To valores.Length - 1 : cmd.Parameters.AddWithValue("@p" & i, CStr(valores(i))) : Next
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
 
     ' A graph of one to four series is stored at the server's time; read back by its moment, as the
     ' compare page lists it, the series it lacks hold what Default.aspx tests for ("" and " ").

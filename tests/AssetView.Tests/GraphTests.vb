@@ -23,21 +23,14 @@ Public Class GraphTests
             Dim d As Integer = Val("" & New SqlCommand("select max(codDevice) from Devices", cn).ExecuteScalar()) + 1
             Dim b As Integer = Val("" & New SqlCommand("select max(CodBlock) from Blocks", cn).ExecuteScalar()) + 1
             Const Bloco = "insert into Blocks (CodBlock, codDevice, Mnemonic, BlockTag, CodHIRTBlock) values (cast(@p0 as int), cast(@p1 as int), @p2, @p3, cast(@p4 as int))"
-            Sql(cn, "insert into Devices (codDevice, DeviceID) values (cast(@p0 as int), @p1)", d, Dev)
-            Sql(cn, "insert into Devices (codDevice, DeviceID) values (cast(@p0 as int), @p1)", d + 1, Dev & "N")
-            Sql(cn, Bloco, b, d, "AO", Dev & "-AO", Nothing)
-            Sql(cn, Bloco, b + 1, d, "TRD", Dev & "-TRD", Nothing)
-            Sql(cn, Bloco, b + 2, d + 2, "HIRT", Dev & "-HIRT", Nothing)
-            Sql(cn, Bloco, b + 3, d + 2, "HVT", Dev & "-HVT", b + 2)
-            Sql(cn, "insert into hart (CodBlock, DeviceID, DeviceTag) values (cast(@p0 as int), @p1, 'FY-H')", b + 2, Dev & "H")
+            Executa("insert into Devices (codDevice, DeviceID) values (cast(@p0 as int), @p1)", d, Dev)
+            Executa("insert into Devices (codDevice, DeviceID) values (cast(@p0 as int), @p1)", d + 1, Dev & "N")
+            Executa(Bloco, b, d, "AO", Dev & "-AO", Nothing)
+            Executa(Bloco, b + 1, d, "TRD", Dev & "-TRD", Nothing)
+            Executa(Bloco, b + 2, d + 2, "HIRT", Dev & "-HIRT", Nothing)
+            Executa(Bloco, b + 3, d + 2, "HVT", Dev & "-HVT", b + 2)
+            Executa("insert into hart (CodBlock, DeviceID, DeviceTag) values (cast(@p0 as int), @p1, 'FY-H')", b + 2, Dev & "H")
         End Using
-    End Sub
-
-    ' The SQL Server stand-in takes text parameters only.
-    Private Shared Sub Sql(cn As SqlConnection, texto As String, ParamArray v() As Object)
-        Dim cmd As New SqlCommand(texto, cn)
-        For i = 0 To v.Length - 1 : cmd.Parameters.AddWithValue("@p" & i, If(v(i) Is Nothing, DBNull.Value, CObj(CStr(v(i))))) : Next
-        cmd.ExecuteNonQuery()
     End Sub
 
     Private Shared Sub Ajusta(tag As String, valor As String)

@@ -12,4 +12,14 @@ Public Module Setup
             AppDomain.Unload(dominio)
         End Try
     End Sub
+
+    ' Runs a statement on the SQL Server stand-in, which takes text parameters only (@p0, @p1, ...).
+    Public Sub Executa(ByVal texto As String, ByVal ParamArray valores() As Object)
+        Using cn As New System.Data.SqlClient.SqlConnection(System.Configuration.ConfigurationManager.AppSettings("connStr"))
+            cn.Open()
+            Dim cmd As New System.Data.SqlClient.SqlCommand(texto, cn)
+            For i = 0 To valores.Length - 1 : cmd.Parameters.AddWithValue("@p" & i, If(valores(i) Is Nothing, DBNull.Value, CObj(CStr(valores(i))))) : Next
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
 End Module
