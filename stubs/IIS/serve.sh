@@ -1,6 +1,6 @@
 #!/bin/bash
 # Stands in for IIS: serves ASP.NET site folders under virtual paths on 127.0.0.1/localhost,
-# Debian's fastcgi-mono-server4 behind Debian's nginx (see /work/notes/iis.md).
+# Debian's fastcgi-mono-server4 behind Debian's nginx.
 #   serve.sh start PORT /VPATH/:FOLDER [/VPATH2/:FOLDER2 ...]   (IIS_EXTRA=file of nginx lines for the server block)
 #   serve.sh stop PORT
 set -e
@@ -25,7 +25,7 @@ cat > "$state/nginx.conf" <<CONF
 pid $state/nginx.pid; error_log $state/nginx-error.log; worker_processes 1;
 events { worker_connections 64; }
 http {
-  include /etc/nginx/mime.types; access_log $state/nginx-access.log; client_max_body_size 200m;
+  include /etc/nginx/mime.types; charset utf-8; access_log $state/nginx-access.log; client_max_body_size 200m;
   client_body_temp_path $state/body; fastcgi_temp_path $state/fastcgi; proxy_temp_path $state/proxy;
   uwsgi_temp_path $state/uwsgi; scgi_temp_path $state/scgi;
   server { listen 127.0.0.1:$port; listen [::1]:$port;
