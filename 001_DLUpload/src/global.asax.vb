@@ -44,7 +44,7 @@ Public Class [Global]
 
     Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when an error occurs
-        Session("Root") = Nothing
+        If Not Context.Session Is Nothing Then Session("Raiz") = Nothing
 
     End Sub
 

@@ -4,7 +4,7 @@
 <body>
 <form id="Form1" method="post" enctype="multipart/form-data" runat="server">
   <asp:Label id="lblRaiz" runat="server" /> &gt; <asp:Label id="lblPath" runat="server" />
-  <a href="<%= IIf(link = "#", "#", "manage.aspx?rootPath=" & link & "&device=" & Device & "&Manufact=" & Manufact) %>">Up</a><br>
+  <a href="<%= IIf(link = "#", "#", "manage.aspx?rootPath=" & Server.UrlEncode(link) & "&device=" & Device & "&Manufact=" & Manufact) %>">Up</a><br>
   <asp:DataGrid id="gridDir" runat="server" AutoGenerateColumns="False" ShowHeader="False">
     <Columns>
       <asp:TemplateColumn><ItemTemplate><asp:Label id="lblP" runat="server" Text='<%# Container.DataItem("Path") %>' /></ItemTemplate></asp:TemplateColumn>

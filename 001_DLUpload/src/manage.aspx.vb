@@ -46,15 +46,16 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
         '----------------------*** Function for upload ***-----------------------
         ' Verifies if InputFile exists a file selected
         Try
-            If Not IsNothing(filUpload.PostedFile) Then
+            If Not IsNothing(filUpload.PostedFile) AndAlso filUpload.PostedFile.FileName <> "" Then
                 ' Recuperat SourceFile
                 Dim oFileInfo As New FileInfo(filUpload.PostedFile.FileName)
                 ' nameDestinationFile = pathDisk("form")+sourceFile("displayForUser")
                 Dim NameDestinationFile As String = lblPath.Text & "\" & oFileInfo.Name
+                If Not IsInsideRoot(NameDestinationFile, Session("Raiz")) Then Throw New Exception("The folder is outside the root.")
                 filUpload.PostedFile.SaveAs(NameDestinationFile)
                 lblMensagem.Text = "File Uploaded with Success!"
                 link = lblPath.Text ' Beginning root path
-                Response.Redirect("manage.aspx?rootPath=" & lblPath.Text & "&device=" & Device & "&Manufact=" & Manufact) ' pass path in querystring
+                Response.Redirect("manage.aspx?rootPath=" & Server.UrlEncode(lblPath.Text) & "&device=" & Device & "&Manufact=" & Manufact) ' pass path in querystring
             Else
                 lblMensagem.Text = "Select a File!"
             End If
@@ -72,7 +73,7 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
                 ' Get File or Folder, Full Name     
                 Dim StrFN As String = (CType(Item.Cells(0).FindControl("lblP"), Label).Text)
                 ' Verifies if item was selected in DataGrid
-                If chk.Checked = True Then
+                If chk.Checked = True AndAlso IsInsideRoot(StrFN, Session("Raiz")) Then
                     Dim Obj As New DirectoryInfo(StrFN)
                     Dim Obj2 As New FileInfo(StrFN)
                     ' Verifies if is Directory or File Object
@@ -87,7 +88,7 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
             Next
 
             ' Reload
-            Response.Redirect("manage.aspx?rootPath=" & lblPath.Text & "&device=" & Device & "&Manufact=" & Manufact)
+            Response.Redirect("manage.aspx?rootPath=" & Server.UrlEncode(lblPath.Text) & "&device=" & Device & "&Manufact=" & Manufact)
         Catch exc As Exception
             lblError.Text = exc.Message
         End Try
@@ -102,7 +103,7 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
                 Dim NameDirectory As String = txtNameDir.Text
                 If CreateDirectory(NameDirectory, lblPath.Text) Then
                     '***** Reload
-                    Response.Redirect("manage.aspx?rootPath=" & lblPath.Text & "&device=" & Device & "&Manufact=" & Manufact)
+                    Response.Redirect("manage.aspx?rootPath=" & Server.UrlEncode(lblPath.Text) & "&device=" & Device & "&Manufact=" & Manufact)
                 Else
                     lblError.Text = "Error Occurred in File Creation"
                 End If
@@ -117,6 +118,7 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
     End Sub
     Public Function CreateDirectory(ByVal NameDirectory As String, ByVal PathCreate As String) As Boolean
         Try
+            If Not IsInsideRoot(PathCreate & "\" & NameDirectory, Session("Raiz")) Then Return False
             Directory.CreateDirectory(PathCreate & "\" & NameDirectory)
             Return True
         Catch e As Exception
@@ -126,6 +128,16 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
 
             oDir = Nothing
         End Try
+    End Function
+
+    ' True when PathCheck is RootPath or lies under it, "\" counting as a folder separator as in the
+    ' paths built here; False when there is no root.
+    Public Shared Function IsInsideRoot(ByVal PathCheck As String, ByVal RootPath As String) As Boolean
+        If RootPath = "" Then Return False
+        Dim Sep As Char = Path.DirectorySeparatorChar
+        Dim RootFull As String = Path.GetFullPath(RootPath.Replace("\"c, Sep)).TrimEnd(Sep)
+        Dim PathFull As String = Path.GetFullPath(PathCheck.Replace("\"c, Sep)).TrimEnd(Sep)
+        Return PathFull = RootFull Or PathFull.StartsWith(RootFull & Sep, StringComparison.Ordinal)
     End Function
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -152,7 +164,7 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
                 link = "#"
             End If
             If rootPath <> "" Then
-                If rootPath <> lblRaiz.Text Then
+                If rootPath <> lblRaiz.Text AndAlso IsInsideRoot(rootPath, Session("Raiz")) Then
                     FillDataGrid(rootPath)
                     lblPath.Text = rootPath
                 End If
@@ -215,7 +227,7 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
         Dim archivo As FileInfo
         Dim results As New DataSet("Messages")
         ' Verifies if Directory is a Subdirectory of the default
-        If objDir.FullName <> Session("Raiz") Then
+        If objDir.FullName <> Session("Raiz") AndAlso Not objDir.Parent Is Nothing Then
             link = objDir.Parent.FullName
         Else
             ' Is the default Root
@@ -232,7 +244,7 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
             r1("Name") = dirs.Name
             r1("Path") = dirs.FullName
             r1("Image") = "images/folder.gif"
-            r1("link") = "manage.aspx?rootPath=" & dirs.FullName & "&device=" & Device & "&Manufact=" & Manufact
+            r1("link") = "manage.aspx?rootPath=" & Server.UrlEncode(dirs.FullName) & "&device=" & Device & "&Manufact=" & Manufact
             ds.Tables("SearchResults").Rows.Add(r1)
             iDr += 1
         Next

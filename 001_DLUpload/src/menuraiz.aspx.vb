@@ -48,7 +48,7 @@ Public Class menuraiz : Inherits System.Web.UI.Page
                 '----------------------*** Function for crete New Directory ***
                 Dim NameDirectory As String = txtNameDir.Text
                 If CreateDirectory(NameDirectory, lblPath.Text) Then
-                    Response.Write("<script language=javascript>parent.mainDLFrame.location.href='defaultview.asp?manuf=" & manuf & "&device=" & device & "'; </script>")
+                    Response.Write("<script language=javascript>parent.mainDLFrame.location.href='defaultview.asp?manuf=" & Server.UrlEncode(manuf) & "&device=" & Server.UrlEncode(device) & "'; </script>")
                 Else
                     lblError.Text = "Error Occurred in File Creation"
                 End If
@@ -63,6 +63,7 @@ Public Class menuraiz : Inherits System.Web.UI.Page
 
     Public Function CreateDirectory(ByVal NameDirectory As String, ByVal PathCreate As String) As Boolean
         Try
+            If Not WebForm1.IsInsideRoot(PathCreate & "\" & NameDirectory, Session("Raiz")) Then Return False
             Directory.CreateDirectory(PathCreate & "\" & NameDirectory)
             Return True
         Catch e As Exception

@@ -66,28 +66,36 @@ Public Class DLUploadTests
         Dim html = Send(Manage)
         Assert.Equal(Root, Span(html, "lblPath"))
         Assert.Contains($"<img src='images/file.gif'> <a href='#'>a.txt</a>", html)
-        Dim sublink = $"manage.aspx?rootPath={Root}/sub&device=d1&Manufact=m1"
+        Dim sublink = $"manage.aspx?rootPath={Web.HttpUtility.UrlEncode(Root & "/sub")}&device=d1&Manufact=m1"
         Assert.Contains($"<img src='images/folder.gif'> <a href='{sublink}'>sub</a>", html)
         html = Send(sublink)
         Assert.Equal(Root & "/sub", Span(html, "lblPath"))
         Assert.Contains($">{Root}/sub/in.txt</span>", html)
-        Assert.Contains($"<a href=""manage.aspx?rootPath={Root}&device=d1&Manufact=m1"">", html)
+        Assert.Contains($"<a href=""manage.aspx?rootPath={Web.HttpUtility.UrlEncode(Root)}&device=d1&Manufact=m1"">", html)
+        ' A folder outside the root is not listed.
+        Assert.DoesNotContain($">{Root}</span></td>", Send($"manage.aspx?rootPath={Path.GetDirectoryName(Root)}&device=d1&Manufact=m1"))
     End Sub
 
     <Fact> Public Sub UploadSavesTheFileIntoTheFolder()
         Dim html = PostBack(Manage, "filUpload=up.txt", "btnUpload=Upload")
         Assert.Equal("data", File.ReadAllText(Root & "/up.txt"))
         Assert.Contains($">{Root}/up.txt</span>", html)
+        ' Opened on a folder outside the root, the page writes nothing there.
+        Dim nome = Path.GetFileName(Root) & ".txt", fora = Path.GetDirectoryName(Root) & "/" & nome
+        PostBack($"manage.aspx?rootPath={Path.GetDirectoryName(Root)}&device=d1&Manufact=m1", "filUpload=" & nome, "btnUpload=Upload")
+        Assert.False(File.Exists(fora) Or File.Exists("/" & nome))
     End Sub
 
     <Fact> Public Sub UploadWithoutFileShowsError()
-        Assert.StartsWith("Error!.", Span(PostBack(Manage, "btnUpload=Upload"), "lblMensagem"))
+        Assert.Equal("Select a File!", Span(PostBack(Manage, "btnUpload=Upload"), "lblMensagem"))
         Assert.Empty(Directory.GetFileSystemEntries(Root))
     End Sub
 
     <Fact> Public Sub CreatesFolder()
         Assert.Contains($">{Root}/nova</span>", PostBack(Manage, "txtNameDir=nova", "btnCreateDir=x"))
         Assert.True(Directory.Exists(Root & "/nova"))
+        Assert.Equal("Error Occurred in File Creation", Span(PostBack(Manage, "txtNameDir=../" & Path.GetFileName(Root) & "x", "btnCreateDir=x"), "lblError"))
+        Assert.False(Directory.Exists(Root & "x"))
     End Sub
 
     <Fact> Public Sub CreateFolderWithoutNameShowsError()
@@ -111,9 +119,13 @@ Public Class DLUploadTests
     End Sub
 
     <Fact> Public Sub MenuCreatesFolderInTheRootAndReloadsMainFrame()
+        Send("addview.aspx?rootPathRoot=" & Root & "&device=d1&manufact=m1")
         Dim html = PostBack(Menu, "txtNameDir=nova", "btnCreateDir=x")
         Assert.True(Directory.Exists(Root & "/nova"))
         Assert.Contains("parent.mainDLFrame.location.href='defaultview.asp?manuf=m1&device=d1'", html)
+        Assert.Contains("defaultview.asp?manuf=O%27Neil&device=d1'", PostBack(Menu.Replace("m1", "O'Neil"), "txtNameDir=outra", "btnCreateDir=x"))
+        Assert.Equal("Error Occurred in File Creation", Span(PostBack(Menu, "txtNameDir=../" & Path.GetFileName(Root) & "x", "btnCreateDir=x"), "lblError"))
+        Assert.False(Directory.Exists(Root & "x"))
         Assert.Equal("Please, Insert the name of Directory!", Span(PostBack(Menu, "txtNameDir=", "btnCreateDir=x"), "lblError"))
     End Sub
 End Class
