@@ -153,8 +153,9 @@ Public Class wcCalendario
             ' The range from midnight of this day up to, but not including, midnight of the next
             ' keeps rows whose column also holds a time of day. A row at 14:30 on this day
             ' matches, and one at 00:00 the next day does not. AddDays also rolls the upper bound
-            ' into the next month or year.
-            dataview.RowFilter = String.Format("{0} >= #{1}# and {0} < #{2}#", DiaColunaNome, day.Date.ToString("MM/dd/yyyy"), day.Date.AddDays(1).ToString("MM/dd/yyyy"))
+            ' into the next month or year. The dates are written in the invariant culture, as the
+            ' filter reads them.
+            dataview.RowFilter = String.Format("{0} >= #{1}# and {0} < #{2}#", DiaColunaNome, day.Date.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture), day.Date.AddDays(1).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture))
             If dataview.Count > 0 Then
                 If (Not IsNothing(DiaComEventoEstilo)) Then
                     cell.ApplyStyle(DiaComEventoEstilo)
