@@ -32,6 +32,7 @@ Public Class IOPCCommunication
         Dim sOPCServer As String
 
 
+        objTrace = New AVTerminal.IPageCommunicationClass
         objTrace.AddLineToReport("Iniciando Read", enumColors.White, 8, "IOPCCommunication")
 
         Try
@@ -125,6 +126,7 @@ Public Class IOPCCommunication
         Dim cancelID As Integer
         Dim k As Integer
 
+        objTrace = New AVTerminal.IPageCommunicationClass
         objTrace.AddLineToReport("Starting Write Parameter", enumColors.White, 8, "IOPCCommunication - Write")
         Try
             ' Slot 1 holds the single item because OPC arrays are 1-based, which matches the count
@@ -156,7 +158,12 @@ Public Class IOPCCommunication
         RaiseEvent ProvideValue(svalue)
     End Sub
 
+    ''' <summary>
+    ''' Removes the group and disconnects from the server, where read got that far.
+    ''' </summary>
     Public Sub FinalizeClass()
+        If Not theOPCGroup Is Nothing Then theOPCServer.OPCGroups.Remove(sOPCGroup)
+        If Not theOPCServer Is Nothing Then theOPCServer.Disconnect()
         Me.Finalize()
     End Sub
 

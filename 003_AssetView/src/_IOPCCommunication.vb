@@ -97,8 +97,7 @@ Public Class _IOPCCommunication
             For i = 1 To NumItems
                 tipo = ItemValues(i).GetType
 
-                ' For any other value type item_cast keeps the previous item's text, or
-                ' Nothing for the first item.
+                ' Any other value type is passed on as its own text.
                 Select Case tipo.FullName
                     Case "System.Single"
                         item_cast = ItemValues(i).ToString()
@@ -108,6 +107,9 @@ Public Class _IOPCCommunication
 
                     Case "System.Byte[]"
                         item_cast = ConverterArrayByteToString(ItemValues(i))
+
+                    Case Else
+                        item_cast = ItemValues(i).ToString()
                 End Select
 
                 Debug.WriteLine(tipo)
@@ -160,23 +162,22 @@ Public Class _IOPCCommunication
     End Function
 
     ''' <summary>
-    ''' Decodes a seven-byte date. The masks keep the low 7 bits for year, 6 for month, 5 for
-    ''' day, 5 for hour and 6 for minute. An out-of-range field makes New Date throw, and the
-    ''' message is rethrown.
+    ''' Decodes a seven-byte date. The masks keep the low 7 bits for year, counted from 1900, 6 for
+    ''' month, 5 for day, 5 for hour and 6 for minute. An out-of-range field makes New Date throw,
+    ''' and the message is rethrown.
     ''' </summary>
     Public Function ConverterFFDataToStrData(ByVal arrEntrada() As Byte) As String
         Dim sdAno, sdMes, sdDia, sdHora, sdMin, sdMSec As Integer
         Dim datalida As Date
         Try
-            sdAno = arrEntrada(0) And Convert.ToInt32("01111111", 2)
+            sdAno = 1900 + (arrEntrada(0) And Convert.ToInt32("01111111", 2))
             sdMes = arrEntrada(1) And Convert.ToInt32("00111111", 2)
             sdDia = arrEntrada(2) And Convert.ToInt32("00011111", 2)
             sdHora = arrEntrada(3) And Convert.ToInt32("00011111", 2)
             sdMin = arrEntrada(4) And Convert.ToInt32("00111111", 2)
-            ' Bytes 5 and 6 form a little-endian millisecond count, and integer assignment
-            ' rounds to even. For example, 0x98 and 0x3A give 15000 ms, which is 15 seconds,
-            ' and 29500 ms rounds to 30.
-            sdMSec = (arrEntrada(5) + (arrEntrada(6) * Convert.ToInt32("256", 10))) / Convert.ToInt32("1000", 10)
+            ' Bytes 5 and 6 form a little-endian millisecond count, cut to whole seconds. For
+            ' example, 0x98 and 0x3A give 15000 ms, which is 15 seconds, and 59999 ms gives 59.
+            sdMSec = (arrEntrada(5) + (arrEntrada(6) * Convert.ToInt32("256", 10))) \ Convert.ToInt32("1000", 10)
 
             datalida = New Date(sdAno, sdMes, sdDia, sdHora, sdMin, sdMSec)
             If IsDate(datalida) Then

@@ -204,11 +204,9 @@ Public Class StartGraph
         Catch ex As Exception
             ' Only the message is carried on. The exception surfaces again at EndInvoke in
             ' fInvokeComplete.
+            Session("Thread") = "Error"
             Throw New Exception(ex.Message)
         Finally
-            ' This also runs on success. fInvokeComplete runs afterwards and overwrites it with
-            ' "False" when EndInvoke doesn't throw.
-            Session("Thread") = "Error"
             Graphs = Nothing
 
         End Try

@@ -7,9 +7,9 @@ Imports System.Diagnostics
 Imports av = AVTerminal
 
 ''' <summary>
-''' Each instance opens its own connection in the constructor and keeps it open, and every query
-''' method below runs on that connection. A failed Open is only traced, so constructing the
-''' object never throws.
+''' Each instance tries its connection in the constructor and closes it again; every query
+''' method below opens that connection for its own run and closes it. A failed Open is only
+''' traced, so constructing the object never throws.
 ''' </summary>
 Public Class cCommonDatabase
     Private objTrace As av.IPageCommunicationClass 'var to Trace Component
@@ -89,6 +89,7 @@ Public Class cCommonDatabase
             cmd.CommandText = (sSQL)
             cmd.CommandType = CommandType.Text
             cmd.Connection = cn
+            cn.Open()
             Dim iParam As Integer
             For iParam = 0 To UBound(svalues)
                 ' The parameter names @svalues0 to @svalues3 must match the placeholders built
@@ -103,6 +104,8 @@ Public Class cCommonDatabase
             cmd = Nothing
             fInsertGraphIntoDB = "Record not Inserted"
             Exit Function
+        Finally
+            cn.Close()
         End Try
 
         Debug.WriteLine("Registro de Grafico Inserido com Sucesso " & "-- " & Now)
@@ -235,6 +238,7 @@ Public Class cCommonDatabase
             cn.ConnectionString = connStr
             cn.Open()
             objTrace.AddLineToReport("Database Connection Opened", av.enumColors.Debug, 8, "cCommonDatabase")
+            cn.Close()
         Catch mex As Exception
             objTrace.AddLineToReport(mex.Message, av.enumColors.Red, 8, "cCommonDatabase - Sub New")
         End Try

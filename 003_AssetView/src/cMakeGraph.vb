@@ -271,6 +271,9 @@ Partial Public Class cMakeGraph
             IPage.AddLineToReport(exception.Message, enumColors.enumERROR, 8, "cMakeGraph - fStepResponse")
             Throw New Exception(exception.Message)
         Finally
+            ' A run that failed while sampling leaves neither a running timer nor a raised flag.
+            If Not timerGraph Is Nothing Then timerGraph.Enabled = False
+            bStepResponseComplete = False
             IOPCCommunicatione.FinalizeClass()
             clsCommonDatabase = Nothing
             IPage = Nothing
@@ -288,7 +291,7 @@ Partial Public Class cMakeGraph
         Dim clsCommonDatabase As cCommonDatabase
         Dim IOPCCommunicatione As IOPCCommunication = Nothing
         Dim lVelocity As Long
-        Dim strTime, strTag As String
+        Dim strTime, strTag(1) As String
         Dim aReadArray(2) As String
         Dim aStepResponseAO(9), aReadDeviation(9), aDeviation(9) As Decimal
         Dim Value As Object
@@ -313,7 +316,11 @@ Partial Public Class cMakeGraph
                 IPage.AddLineToReport("Image Degault Created", enumColors.enumTRACE, 8, "cMakeGraph - fTravelDeviation")
             End If
 
-            strTag = clsCommonDatabase.fGetTagComplete(strDeviceID, "AO")
+            If Me.isHart Then
+                strTag = clsCommonDatabase.fGetTagsHart(strDeviceID)
+            Else
+                strTag(0) = clsCommonDatabase.fGetTagComplete(strDeviceID, "AO")
+            End If
             ' Builds ten cumulative time labels, one per bar, each iDelay * 10 apart; iDelay = 2
             ' gives "20;40;60;...;200".
             For iPosition = 1 To 10
@@ -326,11 +333,11 @@ Partial Public Class cMakeGraph
                 End If
             Next
 
-            aReadArray(1) = strTag & ".READBACK.VALUE"
-            aReadArray(2) = strTag & ".OUT.VALUE"
+            aReadArray(1) = strTag(0) & ".READBACK.VALUE"
+            aReadArray(2) = strTag(0) & ".OUT.VALUE"
             If Me.isHart Then
-                aReadArray(1) = "HI302-O-HIRT-4.A4_VAL.VALUE"
-                aReadArray(2) = "HI302-O-HVT-1.FLOAT_ARRAY_2[1]"
+                aReadArray(1) = strTag(1) & ".A4_VAL.VALUE"
+                aReadArray(2) = strTag(0) & ".FLOAT_ARRAY_2[1]"
             End If
 
             IOPCCommunicatione.read(aReadArray)
@@ -764,7 +771,7 @@ Partial Public Class cMakeGraph
                 System.Threading.Thread.Sleep(iDelay * 1000)
                 Value = IOPCCommunicatione.svalue
 
-                Dim retry As Integer
+                Dim retry As Integer = 0
                 While (Value(1) = "")
                     System.Threading.Thread.Sleep(5000)
                     System.Diagnostics.Debug.WriteLine("Refazendo Leitura " & retry & " Vezes")
@@ -932,16 +939,6 @@ Partial Public Class cMakeGraph
                 Value = IOPCCommunicatione.svalue
 
 
-                Dim valor2 As Decimal = Value(1)
-                Dim valor As Decimal = Value(2)
-
-                If Not iPosition = 0 Then
-                    ' Each step's deviation is index 2 minus index 1, e.g. 50 - 48.7 gives "1.3";
-                    ' the first step starts the string without a separator.
-                    aDeviation = aDeviation & ";" & (valor - valor2)
-                Else
-                    aDeviation &= (valor - valor2)
-                End If
                 Dim retry As Integer = 0
                 While (Value(1) = "")
                     System.Threading.Thread.Sleep(5000)
@@ -952,6 +949,16 @@ Partial Public Class cMakeGraph
                     End If
                     retry += 1
                 End While
+                Dim valor2 As Decimal = Value(1)
+                Dim valor As Decimal = Value(2)
+
+                If Not iPosition = 0 Then
+                    ' Each step's deviation is index 2 minus index 1, e.g. 50 - 48.7 gives "1.3";
+                    ' the first step starts the string without a separator.
+                    aDeviation = aDeviation & ";" & (valor - valor2)
+                Else
+                    aDeviation &= (valor - valor2)
+                End If
 
                 If iPosition = 0 Then
                     aAsFoundAsLeft(0) = "0"

@@ -45,9 +45,8 @@ Public Class default2
         pathImage = Session.SessionID.ToString & ".gif"
         pathFound = Session.SessionID.ToString & "found.gif"
 
-        ' Calling ToString on a missing deviceid throws. isHart and deviceTAG are stored as
-        ' Nothing when absent.
-        Session("DeviceID") = Request.QueryString("deviceid").ToString()
+        ' deviceid, isHart and deviceTAG are stored as Nothing when absent.
+        Session("DeviceID") = Request.QueryString("deviceid")
         Session("isHart") = Request.QueryString("isHart")
         Session("DeviceTAG") = Request.QueryString("deviceTAG")
 

@@ -104,6 +104,7 @@ Public Class m_maintenance_scheduleMonth
             o_RecordSet = Server.CreateObject("ADODB.Recordset")
 
             m_oSchedule.ConnectDB()
+            Try
 
             m_oSchedule.GetScheduleAlarmsCustom(DayBegin, _
                             MonthBegin, _
@@ -117,7 +118,9 @@ Public Class m_maintenance_scheduleMonth
                             "0", _
                             o_RecordSet)
 
+            Finally
             m_oSchedule.DisconnectDB()
+            End Try
 
             pdsDataSet = ConvRecordsetToDataset(o_RecordSet)
 
@@ -241,7 +244,7 @@ Public Class m_maintenance_scheduleMonth
     Private Function ExibirMsgErro(ByVal MsgErro As String)
         ' ToCharArray makes Split break on each '^' and '*' separately, not on the
         ' three-character sequence. So "Msg^*^Trace" becomes "Msg", "", "", "Trace", and index
-        ' 3 below is the text after the full separator.
+        ' 3 below is the text after the full separator; fewer than four parts mean no trace.
         Dim caseSeparator As String = "^*^"
         Dim arrayMsgs() As Char = caseSeparator.ToCharArray
         Dim vMsgErro As String
@@ -251,7 +254,7 @@ Public Class m_maintenance_scheduleMonth
             pLinkTrace = ""
             Dim splitterMensagens As String() = MsgErro.Split(arrayMsgs)
             'OFFLINE
-            If splitterMensagens.Length > 1 Then
+            If splitterMensagens.Length > 3 Then
                 vMsgErro = splitterMensagens(0)
                 vMsgTraceErro = splitterMensagens(3)
                 pLinkTrace = System.Configuration.ConfigurationSettings.AppSettings("ServidorWeb")

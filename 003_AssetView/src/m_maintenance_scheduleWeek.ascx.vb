@@ -58,9 +58,10 @@ Public Class m_maintenance_scheduleWeek
 
             'Verificar a existencia de DataInicial
 
-            If Not IsNothing(Request("DataInicial")) Then
+            If IsDate(Request("DataInicial")) Then
                 ' The request value is converted to Date under the current culture, then rewritten
-                ' as dd/MM/yyyy because ObterAgendaManutencao reads the box by position.
+                ' as dd/MM/yyyy because ObterAgendaManutencao reads the box by position. Text that
+                ' is no date there leaves today's date.
                 Dim iDataInicial As Date = Request("DataInicial")
                 txtDataInicial.Text = iDataInicial.ToString("dd/MM/yyyy")
             Else
@@ -170,8 +171,11 @@ Public Class m_maintenance_scheduleWeek
             Dim RsEventos As ADODB.Recordset = Server.CreateObject("ADODB.Recordset")
 
             oAgendaManager.ConnectDB()
+            Try
             oAgendaManager.GetScheduleAlarmsCustom(DiaInicialPesq, MesInicialPesq, AnoInicialPesq, DiaFinalPesq, MesFinalPesq, AnoFinalPesq, sFiltro1, sFiltro2, "0", "0", RsEventos)
+            Finally
             oAgendaManager.DisconnectDB()
+            End Try
 
             Dim dsPesquisa As DataSet = ConvRecordsetToDataset(RsEventos)
 
@@ -181,7 +185,7 @@ Public Class m_maintenance_scheduleWeek
                 Dim ds As DataSet = AjustarDados(dsPesquisa)
 
                 wcAgenda.Weeks = iWeeks
-                wcAgenda.StartDate = NewDate.AddDays(7)
+                wcAgenda.StartDate = NewDate
                 wcAgenda.TimeScaleInterval = CInt(cboEscalaDivisao.SelectedValue)
                 wcAgenda.StartOfTimeScale = TimeSpan.Parse(cboEscalaInicio.SelectedValue)
                 wcAgenda.EndOfTimeScale = TimeSpan.Parse(cboEscalaFim.SelectedValue)
@@ -422,10 +426,11 @@ Public Class m_maintenance_scheduleWeek
             LinkTrace = ""
 
             ' Split on a Char array cuts at every '^' and every '*' separately. "msg^*^trace"
-            ' gives "msg", "", "", "trace", which is why the trace is read from index 3.
+            ' gives "msg", "", "", "trace", which is why the trace is read from index 3; fewer than
+            ' four parts mean no trace.
             oParametros = CType(MsgErro.Split(arrSeparador), String())
 
-            If oParametros.Length > 1 Then
+            If oParametros.Length > 3 Then
                 MensagemErro = oParametros(0)
                 TraceErro = oParametros(3)
 

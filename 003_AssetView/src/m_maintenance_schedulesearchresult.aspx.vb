@@ -359,6 +359,7 @@ Public Class m_maintenance_schedulesearchresult
 			objRecordSet = Server.CreateObject("ADODB.Recordset")
 
 			objCtrlServer.ConnectDB()
+			Try
 
 			' Exactly one of the four branches runs. Each flag is "1" when a specific device or
 			' title was chosen and "0" when "All" is selected.
@@ -378,7 +379,9 @@ Public Class m_maintenance_schedulesearchresult
 				Call objCtrlServer.GetScheduleAlarmsCustom(DiaInicio, MesInicio, AnoInicio, DiaFim, MesFim, AnoFim, deviceTag, maintenancetitle, "1", "1", objRecordSet)
 			End If
 
+			Finally
 			objCtrlServer.DisconnectDB()
+			End Try
 
 			DataSet = Me.ConvRecordsetToDataset(objRecordSet)
 
@@ -685,7 +688,7 @@ Public Class m_maintenance_schedulesearchresult
 		' the full encoded title.
 		If Titulo.Length > 60 Then
 
-			FormatStrTitle = Server.HtmlEncode(Titulo.Substring(0, 60)) & " . . .<IMG width=20 height=16 src='images/blank.gif' ALT=""" & Server.HtmlEncode(Titulo) & """"
+			FormatStrTitle = Server.HtmlEncode(Titulo.Substring(0, 60)) & " . . .<IMG width=20 height=16 src='images/blank.gif' ALT=""" & Server.HtmlEncode(Titulo) & """>"
 
 			Exit Function
 

@@ -2,6 +2,7 @@
 ' rebuilt). It lets AssetView's OPC classes run: one set of device parameters for the whole process,
 ' by tag name, each a number (Single); a tag not seen before reads 0. A write sets the tag it names,
 ' and a block's READBACK.VALUE follows that block's OUT.VALUE, as a valve moves to its setpoint.
+' A removed group, and every group of a disconnected server, raises no more DataChange.
 Namespace OPCAutomation
 
     Public Class OPCServer
@@ -14,6 +15,13 @@ Namespace OPCAutomation
 
         Public Sub Connect(ByVal ProgID As String)
         End Sub
+
+        ' The groups of this client end with its connection.
+        Public Sub Disconnect()
+            For Each Name As String In New System.Collections.Generic.List(Of String)(OPCGroups.Groups.Keys)
+                OPCGroups.Remove(Name)
+            Next
+        End Sub
     End Class
 
     Public Class OPCServerClass
@@ -21,9 +29,21 @@ Namespace OPCAutomation
     End Class
 
     Public Class OPCGroups
+        Friend ReadOnly Groups As New System.Collections.Generic.Dictionary(Of String, OPCGroup)
+
         Public Function Add(ByVal Name As String) As OPCGroup
-            Return New OPCGroup
+            Groups(Name) = New OPCGroup
+            Return Groups(Name)
         End Function
+
+        ' A removed group is no longer active, so it raises no more DataChange.
+        Public Sub Remove(ByVal Name As Object)
+            Dim Group As OPCGroup = Nothing
+            If Groups.TryGetValue(CStr(Name), Group) Then
+                Group.IsActive = False
+                Groups.Remove(CStr(Name))
+            End If
+        End Sub
     End Class
 
     Public Class OPCItems

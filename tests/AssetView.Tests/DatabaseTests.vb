@@ -6,7 +6,9 @@ Public Class DatabaseTests
     ' A graph of one to four series is stored at the server's time; read back by its moment, as the
     ' compare page lists it, the series it lacks hold what Default.aspx tests for ("" and " ").
     <Fact> Public Sub StoresOneToFourSeriesAndReadsThemBackByMoment()
-        Dim db As New cCommonDatabase
+        ' Each helper gives its connection back, so more of them than the pool holds (100) still work.
+        Dim ajudantes = Enumerable.Range(0, 101).Select(Function(i) New cCommonDatabase).ToList()
+        Dim db = ajudantes(100)
         Dim ausentes() As String = {"", "", " "}
         For n = 1 To 4
             Dim tipo = 900 + n

@@ -90,6 +90,10 @@ Public Class GraphTests
         Assert.True(New cMakeGraph().fTravelDeviation(Dev, 0, "gt"))
         Desenhou()
         Assert.Equal(antes, Linhas(5))
+        ' On a HART device it reads that device's blocks: the bars stand 60 - 10 = 50 high.
+        Ajusta(Dev & "-HIRT.A4_VAL.VALUE", "60") : Ajusta(Dev & "-HVT.FLOAT_ARRAY_2[1]", "10")
+        Assert.True(New cMakeGraph With {.isHart = True}.fTravelDeviation(Dev & "H", 0, "gtr"))
+        Assert.True(Tem(62, 250, Color.Blue) And Not Tem(62, 120, Color.Blue))
     End Sub
 
     <Fact> Public Sub TrendSamplesTheHartValues()

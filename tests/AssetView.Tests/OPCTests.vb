@@ -28,8 +28,9 @@ Public Class OPCTests
 
     <Fact> Public Sub ConvertsFFDate()
         Dim opc As New _IOPCCommunication
-        ' High bits outside the masks are dropped; bytes 5-6 are 15000 ms.
-        Assert.Equal("03/05/0024 14:30:15", opc.ConverterFFDataToStrData(New Byte() {24 + 128, 3 + 64, 5 + 96, 14 + 32, 30 + 64, &H98, &H3A}))
+        ' High bits outside the masks are dropped; the year counts from 1900; bytes 5-6 are 15000 ms, then 59999 ms.
+        Assert.Equal("03/05/2024 14:30:15", opc.ConverterFFDataToStrData(New Byte() {124 + 128, 3 + 64, 5 + 96, 14 + 32, 30 + 64, &H98, &H3A}))
+        Assert.Equal("03/05/2024 14:30:59", opc.ConverterFFDataToStrData(New Byte() {124, 3, 5, 14, 30, &H5F, &HEA}))
         Assert.Throws(Of Exception)(Function() opc.ConverterFFDataToStrData(New Byte() {24, 13, 5, 14, 30, 0, 0}))
     End Sub
 End Class

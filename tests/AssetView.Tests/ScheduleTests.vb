@@ -73,6 +73,9 @@ Public Class ScheduleTests
     End Sub
 
     <Fact> Public Sub WeekOpensAtDefaultsSearchesAgainAndTakesThePopupDate()
+        ' Text that is no date leaves the week at today.
+        Abrir("c_maintenance_schedule.aspx?Acao=AgendaSemana&DataInicial=amanha")
+        Assert.Equal(Texto(Today), Caixa("txtDataInicial"))
         Abrir("c_maintenance_schedule.aspx?Acao=AgendaSemana")
         Assert.Equal(Texto(Today), Caixa("txtDataInicial"))
         Assert.Equal(New String() {"1", "60", "06:00", "20:00"}, New String() {"cboSemana", "cboEscalaDivisao", "cboEscalaInicio", "cboEscalaFim"}.Select(AddressOf Escolhido).ToArray())
