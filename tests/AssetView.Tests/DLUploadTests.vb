@@ -66,12 +66,14 @@ Public Class DLUploadTests
         Dim html = Send(Manage)
         Assert.Equal(Root, Span(html, "lblPath"))
         Assert.Contains($"<img src='images/file.gif'> <a href='#'>a.txt</a>", html)
-        Dim sublink = $"manage.aspx?rootPath={Web.HttpUtility.UrlEncode(Root & "/sub")}&device=d1&Manufact=m1"
+        ' The page encodes "/" as %2f; HttpUtility is not used here, as it would start ASP.NET's
+        ' configuration in this process (see Setup.vb). Root has no other character to encode.
+        Dim sublink = $"manage.aspx?rootPath={(Root & "/sub").Replace("/", "%2f")}&device=d1&Manufact=m1"
         Assert.Contains($"<img src='images/folder.gif'> <a href='{sublink}'>sub</a>", html)
         html = Send(sublink)
         Assert.Equal(Root & "/sub", Span(html, "lblPath"))
         Assert.Contains($">{Root}/sub/in.txt</span>", html)
-        Assert.Contains($"<a href=""manage.aspx?rootPath={Web.HttpUtility.UrlEncode(Root)}&device=d1&Manufact=m1"">", html)
+        Assert.Contains($"<a href=""manage.aspx?rootPath={Root.Replace("/", "%2f")}&device=d1&Manufact=m1"">", html)
         ' A folder outside the root is not listed.
         Assert.DoesNotContain($">{Root}</span></td>", Send($"manage.aspx?rootPath={Path.GetDirectoryName(Root)}&device=d1&Manufact=m1"))
     End Sub
