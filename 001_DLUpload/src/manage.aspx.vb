@@ -74,16 +74,16 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
                 Dim StrFN As String = (CType(Item.Cells(0).FindControl("lblP"), Label).Text)
                 ' Verifies if item was selected in DataGrid
                 If chk.Checked = True AndAlso IsInsideRoot(StrFN, Session("Raiz")) Then
-                    Dim Obj As New DirectoryInfo(StrFN)
-                    Dim Obj2 As New FileInfo(StrFN)
+                    Dim objDir As New DirectoryInfo(StrFN)
+                    Dim objFile As New FileInfo(StrFN)
                     ' Verifies if is Directory or File Object
-                    If Obj.Exists Then
-                        Obj.Delete()
+                    If objDir.Exists Then
+                        objDir.Delete()
                     End If
-                    If Obj2.Exists Then
-                        Obj2.Delete()
+                    If objFile.Exists Then
+                        objFile.Delete()
                     End If
-                    Obj = Nothing
+                    objDir = Nothing
                 End If
             Next
 
@@ -123,10 +123,6 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
             Return True
         Catch e As Exception
             Return False
-        Finally
-            Dim oDir As Directory
-
-            oDir = Nothing
         End Try
     End Function
 
@@ -183,11 +179,9 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
             Dim ds As DataSet = AddMyRow(RootVal) 'Passes value example: C:\developer\...
             dataView.Table = ds.Tables("SearchResults")
 
-            Dim pagedData As DataView = dataView
-
             Me.gridDir.CurrentPageIndex = 0
 
-            gridDir.DataSource = pagedData
+            gridDir.DataSource = dataView
 
             gridDir.DataBind()
 
@@ -225,7 +219,6 @@ Public Class WebForm1 : Inherits System.Web.UI.Page
 
         Dim dirs As DirectoryInfo
         Dim archivo As FileInfo
-        Dim results As New DataSet("Messages")
         ' Verifies if Directory is a Subdirectory of the default
         If objDir.FullName <> Session("Raiz") AndAlso Not objDir.Parent Is Nothing Then
             link = objDir.Parent.FullName

@@ -68,9 +68,6 @@ Public Class menuraiz : Inherits System.Web.UI.Page
             Return True
         Catch e As Exception
             Return False
-        Finally
-            Dim oDir As Directory
-            oDir = Nothing
         End Try
     End Function
 End Class
