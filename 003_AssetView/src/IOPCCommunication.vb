@@ -24,7 +24,7 @@ Public Class IOPCCommunication
     Public Sub read(ByVal arrTags As Array)
         Dim conex As Boolean = False
         Dim cont As Integer
-        Dim NumItems As Integer = UBound(CType(arrTags, System.Array), 1) + 1
+        Dim NumItems As Integer = UBound(arrTags, 1) + 1
         Dim op_itens As Array = Array.CreateInstance(GetType(String), NumItems)
         Dim op_sensorId As Array = Array.CreateInstance(GetType(Integer), NumItems)
         Dim Errors As Array = Array.CreateInstance(GetType(Integer), NumItems)
@@ -69,8 +69,8 @@ Public Class IOPCCommunication
             End If
 
 
-            objTrace.AddLineToReport("Add Group -- " & sOPCGroup.ToString, enumColors.White, 8, "IOPCCommunication")
-            theOPCGroup = CType(theOPCServer.OPCGroups.Add(sOPCGroup.ToString), OPCAutomation.OPCGroup)
+            objTrace.AddLineToReport("Add Group -- " & sOPCGroup, enumColors.White, 8, "IOPCCommunication")
+            theOPCGroup = theOPCServer.OPCGroups.Add(sOPCGroup)
             objTrace.AddLineToReport("Group Added", enumColors.White, 8, "IOPCCommunication")
 
             ' Example: arrTags with bounds 0..3 gives NumItems 4, so the three tags in slots 1..3
@@ -124,7 +124,7 @@ Public Class IOPCCommunication
         Dim xValue As Array = Array.CreateInstance(GetType(Object), 2)
         Dim xErrors As Array = Array.CreateInstance(GetType(Integer), 2)
         Dim cancelID As Integer
-        Dim k As Integer
+        Dim TransactionID As Integer
 
         objTrace = New AVTerminal.IPageCommunicationClass
         objTrace.AddLineToReport("Starting Write Parameter", enumColors.White, 8, "IOPCCommunication - Write")
@@ -134,7 +134,7 @@ Public Class IOPCCommunication
             xServerHandles(1) = mlngServerHandles(index)
             xValue(1) = value
 
-            theOPCGroup.AsyncWrite(1, xServerHandles, xValue, xErrors, k, cancelID)
+            theOPCGroup.AsyncWrite(1, xServerHandles, xValue, xErrors, TransactionID, cancelID)
 
             objTrace.AddLineToReport("Write Complete ", enumColors.White, 8, "IOPCCommunication")
         Catch ex As Exception

@@ -26,12 +26,12 @@ Public Class _IOPCCommunication
 
         Try
 
-            Dim arrItemIds As Array
+            Dim arrClientHandles As Array
             Dim lngNoOfItems As Integer
             Dim arrErrors As Array
 
             'Instance the organizing data structure
-            arrItemIds = System.Array.CreateInstance(GetType(Integer), arrTags.Length)
+            arrClientHandles = System.Array.CreateInstance(GetType(Integer), arrTags.Length)
             arrErrors = System.Array.CreateInstance(GetType(Integer), arrTags.Length)
             m_strReturnValue = System.Array.CreateInstance(GetType(String), arrTags.Length)
 
@@ -64,12 +64,12 @@ Public Class _IOPCCommunication
                 For i = 1 To arrTags.Length - 1
                     ' Client handle i is set equal to i, which is what lets DataChange place
                     ' each value by position.
-                    arrItemIds.SetValue(i, i)
+                    arrClientHandles.SetValue(i, i)
                 Next
 
                 m_theOPCGroup.OPCItems.DefaultIsActive = True
                 lngNoOfItems = arrTags.Length - 1
-                m_theOPCGroup.OPCItems.AddItems(lngNoOfItems, arrTags, arrItemIds, mlngServerHandles, arrErrors)
+                m_theOPCGroup.OPCItems.AddItems(lngNoOfItems, arrTags, arrClientHandles, mlngServerHandles, arrErrors)
 
                 For i = 1 To UBound(arrErrors)
                     If (arrErrors(i) <> 0) Then
@@ -130,16 +130,16 @@ Public Class _IOPCCommunication
     ''' connected first so that the group exists.
     ''' </summary>
     Public Sub Write(ByVal index As Integer, ByVal value As String)
-        Dim ItemCount As Integer
-        Dim arrItemIds As Array = System.Array.CreateInstance(GetType(Integer), 2)
+        Dim CancelID As Integer
+        Dim arrServerHandles As Array = System.Array.CreateInstance(GetType(Integer), 2)
         Dim TransactionID As Integer
         Dim strValues As Array = System.Array.CreateInstance(GetType(Object), 2)
-        Dim lngServerHandles As Array = System.Array.CreateInstance(GetType(Integer), 2)
+        Dim arrErrors As Array = System.Array.CreateInstance(GetType(Integer), 2)
 
-        arrItemIds(1) = mlngServerHandles(index)
+        arrServerHandles(1) = mlngServerHandles(index)
         strValues(1) = value
 
-        m_theOPCGroup.AsyncWrite(1, arrItemIds, strValues, lngServerHandles, TransactionID, ItemCount)
+        m_theOPCGroup.AsyncWrite(1, arrServerHandles, strValues, arrErrors, TransactionID, CancelID)
     End Sub
 
     ''' <summary>
@@ -151,7 +151,7 @@ Public Class _IOPCCommunication
             Dim i As Integer
 
             For i = 0 To arrEntrada.Length - 1
-                sb.Append(Chr(CType(arrEntrada(i).ToString, Integer)))
+                sb.Append(Chr(arrEntrada(i)))
             Next
 
             Return sb.ToString
@@ -167,19 +167,19 @@ Public Class _IOPCCommunication
     ''' and the message is rethrown.
     ''' </summary>
     Public Function ConverterFFDataToStrData(ByVal arrEntrada() As Byte) As String
-        Dim sdAno, sdMes, sdDia, sdHora, sdMin, sdMSec As Integer
+        Dim sdAno, sdMes, sdDia, sdHora, sdMin, sdSeg As Integer
         Dim datalida As Date
         Try
-            sdAno = 1900 + (arrEntrada(0) And Convert.ToInt32("01111111", 2))
-            sdMes = arrEntrada(1) And Convert.ToInt32("00111111", 2)
-            sdDia = arrEntrada(2) And Convert.ToInt32("00011111", 2)
-            sdHora = arrEntrada(3) And Convert.ToInt32("00011111", 2)
-            sdMin = arrEntrada(4) And Convert.ToInt32("00111111", 2)
+            sdAno = 1900 + (arrEntrada(0) And &B01111111)
+            sdMes = arrEntrada(1) And &B00111111
+            sdDia = arrEntrada(2) And &B00011111
+            sdHora = arrEntrada(3) And &B00011111
+            sdMin = arrEntrada(4) And &B00111111
             ' Bytes 5 and 6 form a little-endian millisecond count, cut to whole seconds. For
             ' example, 0x98 and 0x3A give 15000 ms, which is 15 seconds, and 59999 ms gives 59.
-            sdMSec = (arrEntrada(5) + (arrEntrada(6) * Convert.ToInt32("256", 10))) \ Convert.ToInt32("1000", 10)
+            sdSeg = (arrEntrada(5) + (arrEntrada(6) * 256)) \ 1000
 
-            datalida = New Date(sdAno, sdMes, sdDia, sdHora, sdMin, sdMSec)
+            datalida = New Date(sdAno, sdMes, sdDia, sdHora, sdMin, sdSeg)
             If IsDate(datalida) Then
                 Return datalida.ToString("MM/dd/yyyy HH:mm:ss")
             Else
