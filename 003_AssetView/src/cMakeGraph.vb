@@ -31,16 +31,13 @@ Partial Public Class cMakeGraph
 
         Dim IPage As AVTerminal.IPageCommunicationClass = Nothing
 
-        Dim enumColors As AVTerminal.enumColors
-        Dim IOFile As IO.File
-
         Try
             IPage = New AVTerminal.IPageCommunicationClass()
 
 
-            Dim strBaseDir As String = String.Concat(AppDomain.CurrentDomain.BaseDirectory.ToString, "zalmerenGraf/")
+            Dim strBaseDir As String = String.Concat(AppDomain.CurrentDomain.BaseDirectory, "zalmerenGraf/")
 
-            IOFile.Copy(String.Concat(strBaseDir, "images/", "default_graph.gif"), String.Concat(strBaseDir, strSessionID.ToString, ".gif"), True)
+            File.Copy(String.Concat(strBaseDir, "images/", "default_graph.gif"), String.Concat(strBaseDir, strSessionID.ToString, ".gif"), True)
 
         Catch exception As Exception
             IPage.AddLineToReport(exception.Message, enumColors.enumERROR, 8, "cMakeGraf - fCreateDefaultImage")
@@ -49,7 +46,6 @@ Partial Public Class cMakeGraph
             Throw New Exception(exception.Message)
         Finally
             IPage = Nothing
-            IOFile = Nothing
         End Try
         Return True
     End Function
@@ -62,18 +58,17 @@ Partial Public Class cMakeGraph
 
         Dim IPage As AVTerminal.IPageCommunicationClass = Nothing
         Dim iPosition As Integer
-        Dim enumColors As AVTerminal.enumColors
 
         Dim clsCommonDatabase As cCommonDatabase
-        Dim IOPCCommunicatione As IOPCCommunication = Nothing
+        Dim objOPC As IOPCCommunication = Nothing
 
-        Dim aReadArray(2), aTrendValues(1), strGrafData, strTag(1), aAO(1), aArray As String
+        Dim aReadArray(2), aTrendValues(1), strGrafData, strTag(1), aAO(1) As String
         Dim Value As Object
 
         Try
             IPage = New AVTerminal.IPageCommunicationClass()
             clsCommonDatabase = New cCommonDatabase
-            IOPCCommunicatione = New IOPCCommunication
+            objOPC = New IOPCCommunication
 
             System.Diagnostics.Debug.WriteLine("Iniciando -- fTrend")
             IPage.AddLineToReport("Iniciando fTrend", enumColors.enumTRACE, 8, "cMakeGraph - fTrend")
@@ -102,12 +97,12 @@ Partial Public Class cMakeGraph
             aReadArray(5) = strTag(1) & ".TV_VAL.VALUE"
             aReadArray(6) = strTag(1) & ".PV_VAL.VALUE"
 
-            IOPCCommunicatione.read(aReadArray)
-            Value = IOPCCommunicatione.svalue
+            objOPC.read(aReadArray)
+            Value = objOPC.svalue
             ' Saves the current value at index 3 so it can be written back after sampling.
             aAO(0) = Value(3)
             ' The 10 s pause after this write comes before the first sample.
-            IOPCCommunicatione.Write(3, "11")
+            objOPC.Write(3, "11")
             System.Threading.Thread.Sleep(10000)
             '--------------------------------------------------------
             iPosition = 0
@@ -115,19 +110,19 @@ Partial Public Class cMakeGraph
             ' 10 gives 11 samples, each after iDelay s.
             Do
                 System.Threading.Thread.Sleep(iDelay * 1000)
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
 
-                Dim ll As Integer = 0
+                Dim retry As Integer = 0
                 ' Rereads every 5 s while either value is empty and gives up after 11 waits, about
                 ' 55 s.
                 While (Value(5) = "") Or (Value(6) = "")
                     System.Threading.Thread.Sleep(5000)
-                    System.Diagnostics.Debug.WriteLine("Refazendo Leitura " & ll & " Vezes")
-                    Value = IOPCCommunicatione.svalue
-                    If ll = 10 Then
+                    System.Diagnostics.Debug.WriteLine("Refazendo Leitura " & retry & " Vezes")
+                    Value = objOPC.svalue
+                    If retry = 10 Then
                         Throw New Exception("Erro Ao Ler Valores")
                     End If
-                    ll = ll + 1
+                    retry = retry + 1
                 End While
 
                 ' Series are semicolon-separated strings; the first sample starts each one without
@@ -145,7 +140,7 @@ Partial Public Class cMakeGraph
                 iPosition += 10
             Loop While iPosition <= 100
             If Me.isHart Then
-                IOPCCommunicatione.Write(3, aAO(0).ToString)
+                objOPC.Write(3, aAO(0).ToString)
                 System.Threading.Thread.Sleep(10000)
             End If
 
@@ -164,8 +159,8 @@ Partial Public Class cMakeGraph
             clsCommonDatabase = Nothing
             ' Finally runs on error too, so the OPC connection is finalized whichever way the test
             ' ends.
-            IOPCCommunicatione.FinalizeClass()
-            IOPCCommunicatione = Nothing
+            objOPC.FinalizeClass()
+            objOPC = Nothing
         End Try
         Return True
     End Function
@@ -178,17 +173,16 @@ Partial Public Class cMakeGraph
 
         Dim IPage As AVTerminal.IPageCommunicationClass = Nothing
         Dim iPosition As Integer
-        Dim enumColors As AVTerminal.enumColors
 
         Dim clsCommonDatabase As cCommonDatabase
-        Dim IOPCCommunicatione As IOPCCommunication = Nothing
+        Dim objOPC As IOPCCommunication = Nothing
 
-        Dim aReadArray(2), aStepResponse(1), strGrafData, strTag(1), aArray As String
+        Dim aReadArray(2), aStepResponse(1), strGrafData, strTag(1) As String
         Dim Value As Object
         Try
             IPage = New AVTerminal.IPageCommunicationClass()
             clsCommonDatabase = New cCommonDatabase
-            IOPCCommunicatione = New IOPCCommunication
+            objOPC = New IOPCCommunication
 
             System.Diagnostics.Debug.WriteLine("Iniciando -- fStepResponse")
             IPage.AddLineToReport("Starting fStepResponse", enumColors.enumTRACE, 8, "cMakeGraph - fStepResponse")
@@ -216,7 +210,7 @@ Partial Public Class cMakeGraph
                 aReadArray(2) = strTag(0) & ".FLOAT_ARRAY_2[1]" 'Set TV Value
             End If
 
-            IOPCCommunicatione.read(aReadArray)
+            objOPC.read(aReadArray)
 
             ' Assigning a new timer to the WithEvents field re-attaches the Handles clause, so
             ' timerGraph_Elapsed1 still fires for this instance.
@@ -231,7 +225,7 @@ Partial Public Class cMakeGraph
             Do While bStepResponseComplete = False
                 System.Threading.Thread.Sleep(iDelay * 1000)
                 Dim retry As Integer
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
                 retry = 0
                 ' Only index 1 is checked for an empty read; after 10 rereads 5 s apart, about 50
                 ' s, it throws.
@@ -239,7 +233,7 @@ Partial Public Class cMakeGraph
                     retry += 1
                     System.Diagnostics.Debug.WriteLine("Refazendo Leitura " & retry & " Vezes")
                     System.Threading.Thread.Sleep(5000)
-                    Value = IOPCCommunicatione.svalue
+                    Value = objOPC.svalue
                     If retry = 10 Then
                         Throw New Exception("Erro Ao Ler Valores")
                     End If
@@ -274,10 +268,10 @@ Partial Public Class cMakeGraph
             ' A run that failed while sampling leaves neither a running timer nor a raised flag.
             If Not timerGraph Is Nothing Then timerGraph.Enabled = False
             bStepResponseComplete = False
-            IOPCCommunicatione.FinalizeClass()
+            objOPC.FinalizeClass()
             clsCommonDatabase = Nothing
             IPage = Nothing
-            IOPCCommunicatione = Nothing
+            objOPC = Nothing
         End Try
         Return True
     End Function
@@ -286,10 +280,9 @@ Partial Public Class cMakeGraph
 
         Dim IPage As AVTerminal.IPageCommunicationClass = Nothing
         Dim iPosition As Integer
-        Dim enumColors As AVTerminal.enumColors
 
         Dim clsCommonDatabase As cCommonDatabase
-        Dim IOPCCommunicatione As IOPCCommunication = Nothing
+        Dim objOPC As IOPCCommunication = Nothing
         Dim lVelocity As Long
         Dim strTime, strTag(1) As String
         Dim aReadArray(2) As String
@@ -303,7 +296,7 @@ Partial Public Class cMakeGraph
         Try
 
             clsCommonDatabase = New cCommonDatabase()
-            IOPCCommunicatione = New IOPCCommunication()
+            objOPC = New IOPCCommunication()
             IPage = New AVTerminal.IPageCommunicationClass()
             System.Diagnostics.Debug.WriteLine("Iniciando -- fTravelDeviation")
             IPage.AddLineToReport("Starting fTravelDeviation", enumColors.enumTRACE, 8, "cMakeGraph - fTravelDeviation")
@@ -340,7 +333,7 @@ Partial Public Class cMakeGraph
                 aReadArray(2) = strTag(0) & ".FLOAT_ARRAY_2[1]"
             End If
 
-            IOPCCommunicatione.read(aReadArray)
+            objOPC.read(aReadArray)
 
             ' Ten bars, each the mean of ten samples taken iDelay s apart, so the run lasts about
             ' 100 * iDelay s.
@@ -348,7 +341,7 @@ Partial Public Class cMakeGraph
                 Dim iArray As Integer = 0
                 For iArray = 0 To 9
                     System.Threading.Thread.Sleep(iDelay * 1000)
-                    Value = IOPCCommunicatione.svalue
+                    Value = objOPC.svalue
                     ' Readings go straight into Decimal; this test has no retry loop.
                     aStepResponseAO(iArray) = Value(1)
 
@@ -358,7 +351,7 @@ Partial Public Class cMakeGraph
 
                 iArray = 0
                 For iArray = 0 To 9
-                    aDeviation(iArray) = CType((aStepResponseAO(iArray) - aReadDeviation(iArray)), String)
+                    aDeviation(iArray) = aStepResponseAO(iArray) - aReadDeviation(iArray)
                 Next iArray
 
                 DvAvg = 0
@@ -375,10 +368,10 @@ Partial Public Class cMakeGraph
                     ' Decimal.ToString follows the current culture, so a value can come out as
                     ' "0,5"; turning commas into points keeps ";" the only delimiter, e.g.
                     ' "0,5;1,25" becomes "0.5;1.25".
-                    aTravelDeviation(0) = Replace(aTravelDeviation(0).ToString, ",", ".")
+                    aTravelDeviation(0) = Replace(aTravelDeviation(0), ",", ".")
                 Else
                     aTravelDeviation(0) = String.Concat(aTravelDeviation(0), ";", DvAvg.ToString)
-                    aTravelDeviation(0) = Replace(aTravelDeviation(0).ToString, ",", ".")
+                    aTravelDeviation(0) = Replace(aTravelDeviation(0), ",", ".")
                 End If
                 ' Redrawn after each bar; this test only draws and writes nothing to the database.
                 Call makeGrafBAR(aTravelDeviation, 1, strSessionID, 100, 10, strTime)
@@ -389,8 +382,8 @@ Partial Public Class cMakeGraph
             IPage.AddLineToReport(exception.Message, enumColors.enumERROR, 8, "cMakeGraph - fTravelDeviation")
             Throw New Exception(exception.Message)
         Finally
-            IOPCCommunicatione.FinalizeClass()
-            IOPCCommunicatione = Nothing
+            objOPC.FinalizeClass()
+            objOPC = Nothing
             clsCommonDatabase = Nothing
             IPage = Nothing
         End Try
@@ -405,18 +398,17 @@ Partial Public Class cMakeGraph
 
         Dim IPage As AVTerminal.IPageCommunicationClass = Nothing
         Dim iPosition As Integer
-        Dim enumColors As AVTerminal.enumColors
 
         Dim clsCommonDatabase As cCommonDatabase
-        Dim IOPCCommunicatione As IOPCCommunication = Nothing
+        Dim objOPC As IOPCCommunication = Nothing
 
-        Dim aReadArray(2), aCharValues(0), strGrafData, strTag(1), aAO(1), aArray(1) As String
+        Dim aReadArray(2), aCharValues(0), strGrafData, strTag(1), aArray(1) As String
         Dim Value As Object
 
         Try
             IPage = New AVTerminal.IPageCommunicationClass()
             clsCommonDatabase = New cCommonDatabase
-            IOPCCommunicatione = New IOPCCommunication
+            objOPC = New IOPCCommunication
 
             IPage.AddLineToReport("Iniciando Gráfico Characterization", enumColors.enumTRACE, 8, "fCharacterization")
 
@@ -450,28 +442,28 @@ Partial Public Class cMakeGraph
             End If
 
             IPage.AddLineToReport("Making Read Parameters", enumColors.enumTRACE, 8, "fCharacterization")
-            IOPCCommunicatione.read(aReadArray)
+            objOPC.read(aReadArray)
             IPage.AddLineToReport("Read Complete", enumColors.enumTRACE, 8, "fCharacterization")
 
             If Me.isHart Then
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
                 'guarda no array os valores do parametro criador de mensagens
                 aArray(0) = Value(3)
                 aArray(1) = Value(4)
 
                 'fixa o valor '0' no parametro criador de mensagens
-                IOPCCommunicatione.Write(4, "0")
+                objOPC.Write(4, "0")
                 IPage.AddLineToReport("Waiting 10000 MileSeconds Set some Parameters, cor.enumDKGREEN", , 8, "fCharacterization")
                 System.Threading.Thread.Sleep(10000)
                 'fixa o valor '12' no parametro do RD - requisição de dado
-                IOPCCommunicatione.Write(3, "12")
+                objOPC.Write(3, "12")
 
                 System.Threading.Thread.Sleep(10000)
             End If
 
             ' Index 2 is the output the ramp writes; setting it to 0 first makes every run start
             ' from the same end.
-            IOPCCommunicatione.Write(2, "0")
+            objOPC.Write(2, "0")
 
 
             IPage.AddLineToReport("Waiting " & CStr((iDelay * 1000)) & " MileSeconds for Write 0 in Valve", enumColors.enumTRACE, 8, "fCharacterization")
@@ -481,19 +473,19 @@ Partial Public Class cMakeGraph
             For iPosition = 0 To 100 Step 10
                 System.Diagnostics.Debug.WriteLine("Escrever o Valor " & iPosition & " no Parametro AO.OUT" & " -- " & Now)
                 IPage.AddLineToReport("Writing Value - " & CStr(iPosition), enumColors.enumTRACE, 8, "fCharacterization")
-                IOPCCommunicatione.Write(2, iPosition.ToString())
+                objOPC.Write(2, iPosition.ToString())
                 If Me.isHart Then
                     System.Threading.Thread.Sleep(10000)
                 End If
                 System.Threading.Thread.Sleep(iDelay * 1000)
                 IPage.AddLineToReport("Waiting " & CStr((iDelay * 10000)) & " For Get Values", enumColors.enumTRACE, 8, "fCharacterization")
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
                 Dim retry As Integer = 0
                 While (Value(1) = "")
                     System.Threading.Thread.Sleep(5000)
                     System.Diagnostics.Debug.WriteLine("Retry GetValues " & retry & " Times")
                     IPage.AddLineToReport("Retry GetValues " & retry & " Times", enumColors.enumWARNING, 8, "fCharacterization")
-                    Value = IOPCCommunicatione.svalue
+                    Value = objOPC.svalue
                     If retry = 10 Then
                         IPage.AddLineToReport("Error in Retry GetValues", enumColors.enumERROR, 8, "fCharacterization")
                         Throw New Exception("Error in Retry GetValues - fCharacterization")
@@ -515,8 +507,8 @@ Partial Public Class cMakeGraph
 
             If Me.isHart Then
                 'restauração dos parametros ao seu valor original
-                IOPCCommunicatione.Write(4, aArray(1).ToString())
-                IOPCCommunicatione.Write(3, aArray(0).ToString())
+                objOPC.Write(4, aArray(1).ToString())
+                objOPC.Write(3, aArray(0).ToString())
 
                 IPage.AddLineToReport("Making Backup Restore of Parameters Needed", enumColors.enumTRACE, 8, "fCharacterization")
             End If
@@ -535,9 +527,9 @@ Partial Public Class cMakeGraph
             IPage.AddLineToReport(exception.Message, enumColors.enumERROR, 8, "cMakeGraph - fCharacterization")
             Throw New Exception(exception.Message)
         Finally
-            IOPCCommunicatione.FinalizeClass()
+            objOPC.FinalizeClass()
             clsCommonDatabase = Nothing
-            IOPCCommunicatione = Nothing
+            objOPC = Nothing
             IPage = Nothing
         End Try
         Return True
@@ -550,18 +542,17 @@ Partial Public Class cMakeGraph
 
         Dim IPage As AVTerminal.IPageCommunicationClass = Nothing
         Dim iPosition As Integer
-        Dim enumColors As AVTerminal.enumColors
 
         Dim clsCommonDatabase As cCommonDatabase
-        Dim IOPCCommunicatione As IOPCCommunication = Nothing
+        Dim objOPC As IOPCCommunication = Nothing
 
-        Dim aReadArray(2), aHisteresis(0), strGrafData, strTag(1), aAO(1), aArray(1) As String
+        Dim aReadArray(2), aHisteresis(0), strGrafData, strTag(1), aArray(1) As String
         Dim boolUp As Boolean
         Dim Value As Object
 
         Try
 
-            IOPCCommunicatione = New IOPCCommunication
+            objOPC = New IOPCCommunication
             clsCommonDatabase = New cCommonDatabase
             IPage = New AVTerminal.IPageCommunicationClass()
 
@@ -590,33 +581,33 @@ Partial Public Class cMakeGraph
                 aReadArray(4) = strTag(0) & ".U8B_ARRAY_3[18]"
             End If
 
-            IOPCCommunicatione.read(aReadArray)
+            objOPC.read(aReadArray)
             If Me.isHart Then
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
                 'guarda no array os valores atuais do CM e RD
                 aArray(0) = Value(3)
                 aArray(1) = Value(4)
 
                 'escreve no CM e RD os valores '0'(zero) e '12'
-                IOPCCommunicatione.Write(4, "0") 'Set RD value
+                objOPC.Write(4, "0") 'Set RD value
                 System.Threading.Thread.Sleep(10000)
-                IOPCCommunicatione.Write(3, "12") 'Set CM value
+                objOPC.Write(3, "12") 'Set CM value
                 System.Threading.Thread.Sleep(10000)
             End If
 
             System.Diagnostics.Debug.WriteLine("Levar a Válvula pra Zero 0")
-            IOPCCommunicatione.Write(2, "0")
+            objOPC.Write(2, "0")
             ' A fixed 10 s wait after zeroing, independent of iDelay.
             System.Threading.Thread.Sleep(10000)
 
             For iPosition = 0 To 100 Step 10
                 System.Diagnostics.Debug.WriteLine("Escrever o Valor " & iPosition & " no Parametro AO.OUT" & " -- " & Now)
-                IOPCCommunicatione.Write(2, iPosition.ToString())
+                objOPC.Write(2, iPosition.ToString())
                 If Me.isHart Then
                     System.Threading.Thread.Sleep(10000)
                 End If
                 System.Threading.Thread.Sleep(iDelay * 1000)
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
                 If iPosition = 0 Then
                     aHisteresis(0) = Value(1)
                 Else
@@ -639,7 +630,7 @@ Partial Public Class cMakeGraph
 
                 ' boolUp turns False only after the write at 0, so every step of this loop writes.
                 If boolUp = True Then
-                    IOPCCommunicatione.Write(2, iPosition.ToString())
+                    objOPC.Write(2, iPosition.ToString())
                 End If
                 If iPosition = 0 Then
                     boolUp = False
@@ -648,7 +639,7 @@ Partial Public Class cMakeGraph
                     System.Threading.Thread.Sleep(10000)
                 End If
                 System.Threading.Thread.Sleep(iDelay * 1000)
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
 
                 ' No retry loop here; an empty reading becomes an empty field between semicolons.
                 aHisteresis(0) = aHisteresis(0) & ";" & Value(1)
@@ -658,9 +649,9 @@ Partial Public Class cMakeGraph
 
             If Me.isHart Then
                 'restauração dos parametros ao seu valor original
-                IOPCCommunicatione.Write(4, aArray(1).ToString())
+                objOPC.Write(4, aArray(1).ToString())
                 System.Threading.Thread.Sleep(10000)
-                IOPCCommunicatione.Write(3, aArray(0).ToString())
+                objOPC.Write(3, aArray(0).ToString())
                 System.Threading.Thread.Sleep(10000)
             End If
 
@@ -674,9 +665,9 @@ Partial Public Class cMakeGraph
             IPage.AddLineToReport(exception.Message, enumColors.enumERROR, 8, "cMakeGraph - fHisteresis")
             Throw New Exception(exception.Message)
         Finally
-            IOPCCommunicatione.FinalizeClass()
+            objOPC.FinalizeClass()
             clsCommonDatabase = Nothing
-            IOPCCommunicatione = Nothing
+            objOPC = Nothing
             IPage = Nothing
         End Try
         Return True
@@ -690,19 +681,18 @@ Partial Public Class cMakeGraph
 
         Dim IPage As AVTerminal.IPageCommunicationClass = Nothing
         Dim iPosition As Integer
-        Dim enumColors As AVTerminal.enumColors
 
         Dim clsCommonDatabase As cCommonDatabase
-        Dim IOPCCommunicatione As IOPCCommunication = Nothing
+        Dim objOPC As IOPCCommunication = Nothing
 
-        Dim aReadArray(4), aValveSignature(2), aValveSignature_Legend(2), strGrafData, strTag(1), aAO(1), aArray(1) As String
+        Dim aReadArray(4), aValveSignature(2), aValveSignature_Legend(2), strGrafData, strTag(1), aArray(1) As String
         Dim boolUp As Boolean
         Dim Value As Object
 
         Try
             IPage = New AVTerminal.IPageCommunicationClass()
             clsCommonDatabase = New cCommonDatabase
-            IOPCCommunicatione = New IOPCCommunication
+            objOPC = New IOPCCommunication
 
             System.Diagnostics.Debug.WriteLine("Iniciando -- fValveSignature")
 
@@ -742,40 +732,40 @@ Partial Public Class cMakeGraph
             aValveSignature_Legend(1) = "SENSOR OUT2"
             aValveSignature_Legend(2) = "SENSOR IN"
 
-            IOPCCommunicatione.read(aReadArray)
+            objOPC.read(aReadArray)
 
             If Me.isHart Then
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
                 'guarda no array os valores atuais do CM e RD
                 aArray(0) = Value(5)
                 aArray(1) = Value(6)
 
                 'escreve no CM e RD os valores '0'(zero) e '12'
-                IOPCCommunicatione.Write(5, "12")   'Set CM value
+                objOPC.Write(5, "12")   'Set CM value
                 System.Threading.Thread.Sleep(10000)
-                IOPCCommunicatione.Write(6, "0")    'Set RD value
+                objOPC.Write(6, "0")    'Set RD value
                 System.Threading.Thread.Sleep(15000)
             End If
 
             System.Diagnostics.Debug.WriteLine("Levar Válvula para Zero")
-            IOPCCommunicatione.Write(4, "0")
+            objOPC.Write(4, "0")
 
             System.Threading.Thread.Sleep(iDelay * 1000)
 
             For iPosition = 0 To 100 Step 10
                 System.Diagnostics.Debug.WriteLine("Escrever o Valor " & iPosition & " no Parametro AO.OUT" & " -- " & Now)
-                IOPCCommunicatione.Write(4, iPosition.ToString())
+                objOPC.Write(4, iPosition.ToString())
                 If Me.isHart Then
                     System.Threading.Thread.Sleep(10000)
                 End If
                 System.Threading.Thread.Sleep(iDelay * 1000)
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
 
                 Dim retry As Integer = 0
                 While (Value(1) = "")
                     System.Threading.Thread.Sleep(5000)
                     System.Diagnostics.Debug.WriteLine("Refazendo Leitura " & retry & " Vezes")
-                    Value = IOPCCommunicatione.svalue
+                    Value = objOPC.svalue
                     If retry = 10 Then
                         Throw New Exception("Erro Ao Ler Valores")
                     End If
@@ -806,7 +796,7 @@ Partial Public Class cMakeGraph
 
 
                 If boolUp = True Then
-                    IOPCCommunicatione.Write(4, iPosition.ToString())
+                    objOPC.Write(4, iPosition.ToString())
                 End If
                 If iPosition = 0 Then
 
@@ -816,7 +806,7 @@ Partial Public Class cMakeGraph
                     System.Threading.Thread.Sleep(10000)
                 End If
                 System.Threading.Thread.Sleep(iDelay * 1000)
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
                 aValveSignature(0) = aValveSignature(0) & ";" & Value(1)
                 aValveSignature(1) = aValveSignature(1) & ";" & Value(2)
                 aValveSignature(2) = aValveSignature(2) & ";" & Value(3)
@@ -826,9 +816,9 @@ Partial Public Class cMakeGraph
 
             If Me.isHart Then
                 'restauração dos parametros ao seu valor original
-                IOPCCommunicatione.Write(5, aArray(0))
+                objOPC.Write(5, aArray(0))
                 System.Threading.Thread.Sleep(10000)
-                IOPCCommunicatione.Write(6, aArray(1))
+                objOPC.Write(6, aArray(1))
                 System.Threading.Thread.Sleep(10000)
             End If
 
@@ -842,9 +832,9 @@ Partial Public Class cMakeGraph
             IPage.AddLineToReport(exception.Message, enumColors.enumERROR, 8, "cMakeGraph - fValveSignature")
             Throw New Exception(exception.Message)
         Finally
-            IOPCCommunicatione.FinalizeClass()
+            objOPC.FinalizeClass()
             clsCommonDatabase = Nothing
-            IOPCCommunicatione = Nothing
+            objOPC = Nothing
             IPage = Nothing
         End Try
         Return True
@@ -858,18 +848,17 @@ Partial Public Class cMakeGraph
 
         Dim IPage As AVTerminal.IPageCommunicationClass = Nothing
         Dim iPosition As Integer
-        Dim enumColors As AVTerminal.enumColors
         Dim clsCommonDatabase As cCommonDatabase
-        Dim IOPCCommunicatione As IOPCCommunication = Nothing
+        Dim objOPC As IOPCCommunication = Nothing
 
-        Dim aReadArray(2), aAsFoundAsLeft(0), aDeviation, aResume(0), strGrafData, strTag(1), aAO(1), aArray(1) As String
+        Dim aReadArray(2), aAsFoundAsLeft(0), aDeviation, aResume(0), strGrafData, strTag(1), aArray(1) As String
         Dim Value As Object
-        Dim boolGETDART As Boolean
+        Dim boolSavedValuesRead As Boolean
 
 
         Try
             clsCommonDatabase = New cCommonDatabase
-            IOPCCommunicatione = New IOPCCommunication
+            objOPC = New IOPCCommunication
             IPage = New AVTerminal.IPageCommunicationClass()
 
             System.Diagnostics.Debug.WriteLine("Iniciando -- fAsFoundAsLeft")
@@ -897,19 +886,19 @@ Partial Public Class cMakeGraph
                 aReadArray(4) = strTag(0) & ".U8B_ARRAY_3[18]"
             End If
 
-            IOPCCommunicatione.read(aReadArray)
+            objOPC.read(aReadArray)
             If Me.isHart Then
-                boolGETDART = False
+                boolSavedValuesRead = False
                 ' This wait has no limit: it polls every 5 s until both saved parameters read
                 ' non-empty.
-                While Not boolGETDART
-                    Value = IOPCCommunicatione.svalue
+                While Not boolSavedValuesRead
+                    Value = objOPC.svalue
 
 
                     If Not (Value(3) = "") And Not (Value(4) = "") Then
-                        boolGETDART = True
+                        boolSavedValuesRead = True
                     Else
-                        boolGETDART = False
+                        boolSavedValuesRead = False
                         Threading.Thread.Sleep(5000)
                     End If
 
@@ -918,46 +907,46 @@ Partial Public Class cMakeGraph
                 aArray(1) = Value(4)
 
                 'fixa o valor '0' no parametro criador de mensagens
-                IOPCCommunicatione.Write(4, "0")
+                objOPC.Write(4, "0")
                 System.Threading.Thread.Sleep(10000)
                 'fixa o valor '9' no parametro do RD - requisição de dado
-                IOPCCommunicatione.Write(3, "9")
+                objOPC.Write(3, "9")
                 System.Threading.Thread.Sleep(10000)
             End If
-            IOPCCommunicatione.Write(2, "0")
+            objOPC.Write(2, "0")
 
             System.Threading.Thread.Sleep(iDelay * 1000)
 
             System.Diagnostics.Debug.WriteLine("Primeiro Write para 0 -- Baixar a Valvula")
             For iPosition = 0 To 100 Step 10
                 System.Diagnostics.Debug.WriteLine("Escrever o Valor " & iPosition & " no Parametro AO.OUT" & " -- " & Now)
-                IOPCCommunicatione.Write(2, iPosition.ToString())
+                objOPC.Write(2, iPosition.ToString())
                 If Me.isHart Then
                     System.Threading.Thread.Sleep(10000)
                 End If
                 System.Threading.Thread.Sleep(iDelay * 1000)
-                Value = IOPCCommunicatione.svalue
+                Value = objOPC.svalue
 
 
                 Dim retry As Integer = 0
                 While (Value(1) = "")
                     System.Threading.Thread.Sleep(5000)
                     System.Diagnostics.Debug.WriteLine("Refazendo Leitura " & retry & " Vezes")
-                    Value = IOPCCommunicatione.svalue
+                    Value = objOPC.svalue
                     If retry = 10 Then
                         Throw New Exception("Erro Ao Ler Valores")
                     End If
                     retry += 1
                 End While
-                Dim valor2 As Decimal = Value(1)
-                Dim valor As Decimal = Value(2)
+                Dim valorReadback As Decimal = Value(1)
+                Dim valorOut As Decimal = Value(2)
 
                 If Not iPosition = 0 Then
                     ' Each step's deviation is index 2 minus index 1, e.g. 50 - 48.7 gives "1.3";
                     ' the first step starts the string without a separator.
-                    aDeviation = aDeviation & ";" & (valor - valor2)
+                    aDeviation = aDeviation & ";" & (valorOut - valorReadback)
                 Else
-                    aDeviation &= (valor - valor2)
+                    aDeviation &= (valorOut - valorReadback)
                 End If
 
                 If iPosition = 0 Then
@@ -977,11 +966,11 @@ Partial Public Class cMakeGraph
             If Me.isHart Then
                 'restauração dos parametros ao seu valor original
                 If Not aArray(1) = "0" Then
-                    IOPCCommunicatione.Write(4, aArray(1).ToString())
+                    objOPC.Write(4, aArray(1).ToString())
                     System.Threading.Thread.Sleep(10000)
                 End If
                 If Not aArray(0) = "9" Then
-                    IOPCCommunicatione.Write(3, aArray(0).ToString())
+                    objOPC.Write(3, aArray(0).ToString())
                     System.Threading.Thread.Sleep(10000)
                 End If
             End If
@@ -998,8 +987,8 @@ Partial Public Class cMakeGraph
             Throw New Exception(exception.Message)
         Finally
             clsCommonDatabase = Nothing
-            IOPCCommunicatione.FinalizeClass()
-            IOPCCommunicatione = Nothing
+            objOPC.FinalizeClass()
+            objOPC = Nothing
             IPage = Nothing
         End Try
         Return True
@@ -1013,15 +1002,12 @@ Partial Public Class cMakeGraph
 
         Dim IPage As AVTerminal.IPageCommunicationClass = Nothing
         System.Diagnostics.Debug.WriteLine("Iniciando -- sDeleteFileGraph")
-        Dim enumColors As AVTerminal.enumColors
-        Dim oFile As IO.File = Nothing
         Try
             IPage = New AVTerminal.IPageCommunicationClass()
 
-            Dim strBaseDir, strFullName As String
+            Dim strBaseDir As String
 
-            strBaseDir = AppDomain.CurrentDomain.BaseDirectory.ToString
-            strFullName = strBaseDir
+            strBaseDir = AppDomain.CurrentDomain.BaseDirectory
 
             ' GetFullPath resolves "." and ".." segments before the comparison, so the check sees
             ' the real location.
@@ -1031,7 +1017,7 @@ Partial Public Class cMakeGraph
             If Not strRoot.EndsWith(Path.DirectorySeparatorChar.ToString) Then
                 strRoot = strRoot & Path.DirectorySeparatorChar
             End If
-            Dim strTarget As String = Path.GetFullPath(strFullName + strFileName)
+            Dim strTarget As String = Path.GetFullPath(strBaseDir + strFileName)
 
             ' The target must be strictly longer than the root and start with it, compared
             ' case-insensitively, so only files inside the application directory can be deleted; a
@@ -1048,7 +1034,6 @@ Partial Public Class cMakeGraph
             IPage.AddLineToReport(exception.Message, enumColors.enumERROR, 8, "cMakeGraph - fDeleteFileGraph")
             Throw New Exception(exception.Message)
         Finally
-            oFile = Nothing
             IPage = Nothing
         End Try
         System.Diagnostics.Debug.WriteLine("Finzalizando -- sDeleteFileGraph")
