@@ -40,23 +40,22 @@ Public Class _Default
     Private Sub dropTypes_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles dropTypes.SelectedIndexChanged
 
         Dim Comm As New cCommonDatabase
-        Dim IDataReader As System.Data.DataTable
-        Dim stRow As System.Data.DataRow
+        Dim dtGraficos As System.Data.DataTable
 
         Try
             dropGraph1.Items.Clear()
             dropGraph2.Items.Clear()
 
             'Procura a relacao de graficos no banco de dados.
-            IDataReader = Comm.fGetInformationOfGraphs(CInt(dropTypes.SelectedValue))
+            dtGraficos = Comm.fGetInformationOfGraphs(CInt(dropTypes.SelectedValue))
 
             ' Only a returned DataTable is bound; any other result leaves both lists empty.
-            If TypeOf IDataReader Is System.Data.DataTable Then
-                dropGraph1.DataSource = IDataReader
+            If TypeOf dtGraficos Is System.Data.DataTable Then
+                dropGraph1.DataSource = dtGraficos
                 dropGraph1.DataTextField = "eventmoment"
                 dropGraph1.DataValueField = "idGrafico"
 
-                dropGraph2.DataSource = IDataReader
+                dropGraph2.DataSource = dtGraficos
                 dropGraph2.DataTextField = "eventmoment"
                 dropGraph2.DataValueField = "idGrafico"
 
@@ -68,17 +67,14 @@ Public Class _Default
         Finally
 
             Comm = Nothing
-            stRow = Nothing
-            IDataReader = Nothing
+            dtGraficos = Nothing
         End Try
 
     End Sub
 
     Private Sub btnCompareGraph_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCompareGraph.Click
         Dim objDB As New cCommonDatabase
-        Dim graficos As New cMakeGraph
         Dim MyArXValues As String()
-        Dim MyArYValues As String()
 
         btnCompareGraph.Enabled = False
 
@@ -97,7 +93,6 @@ Public Class _Default
         If vCompare(5) <> " " Then  'Possui signature
 
             ReDim MyArXValues(3)
-            ReDim MyArYValues(3)
             MyArXValues(0) = vCompare(2)
             MyArXValues(1) = vCompare(3)
             MyArXValues(2) = vCompare(4)
@@ -105,19 +100,16 @@ Public Class _Default
 
         ElseIf vCompare(4) <> "" Then
             ReDim MyArXValues(2)
-            ReDim MyArYValues(2)
             MyArXValues(0) = vCompare(2)
             MyArXValues(1) = vCompare(3)
             MyArXValues(2) = vCompare(4)
 
         ElseIf vCompare(3) <> "" Then
             ReDim MyArXValues(1)
-            ReDim MyArYValues(1)
             MyArXValues(0) = vCompare(2)
             MyArXValues(1) = vCompare(3)
         ElseIf vCompare(2) <> "" Then
             ReDim MyArXValues(0)
-            ReDim MyArYValues(0)
             MyArXValues(0) = vCompare(2)
 
         End If
@@ -126,8 +118,8 @@ Public Class _Default
 
         ' The image name passed here plus ".gif" must match ImageUrl below. Note that the entry
         ' picked in dropGraph1 is shown in imgGraph2.
-        Session("objGraph").makeGraf(MyArXValues, CInt(dropTypes.SelectedValue), Session.SessionID.ToString)
-        imgGraph2.ImageUrl = Session.SessionID.ToString & ".gif"
+        Session("objGraph").makeGraf(MyArXValues, CInt(dropTypes.SelectedValue), Session.SessionID)
+        imgGraph2.ImageUrl = Session.SessionID & ".gif"
         imgGraph2.Visible = True
         imgGraph2.DataBind()
 
@@ -136,7 +128,6 @@ Public Class _Default
         vCompare = objDB.fGetGraphIntoDB(dropGraph2.SelectedItem.Text)
         If vCompare(5) <> " " Then  'Possui signature
             ReDim MyArXValues(3)
-            ReDim MyArYValues(3)
             MyArXValues(0) = vCompare(2)
             MyArXValues(1) = vCompare(3)
             MyArXValues(2) = vCompare(4)
@@ -145,20 +136,17 @@ Public Class _Default
 
         ElseIf vCompare(4) <> "" Then
             ReDim MyArXValues(2)
-            ReDim MyArYValues(2)
             MyArXValues(0) = vCompare(2)
             MyArXValues(1) = vCompare(3)
             MyArXValues(2) = vCompare(4)
 
         ElseIf vCompare(3) <> "" Then
             ReDim MyArXValues(1)
-            ReDim MyArYValues(1)
             MyArXValues(0) = vCompare(2)
             MyArXValues(1) = vCompare(3)
 
         ElseIf vCompare(2) <> "" Then
             ReDim MyArXValues(0)
-            ReDim MyArYValues(0)
             MyArXValues(0) = vCompare(2)
 
         End If
@@ -168,9 +156,9 @@ Public Class _Default
 
         ' The "1" suffix keeps this file from overwriting the first graph's file for the same
         ' session.
-        Session("objGraph").makeGraf(MyArXValues, CInt(dropTypes.SelectedValue), Session.SessionID.ToString & "1")
+        Session("objGraph").makeGraf(MyArXValues, CInt(dropTypes.SelectedValue), Session.SessionID & "1")
 
-        imgGraph1.ImageUrl = Session.SessionID.ToString & "1.gif"
+        imgGraph1.ImageUrl = Session.SessionID & "1.gif"
         imgGraph1.Visible = True
         imgGraph1.DataBind()
 

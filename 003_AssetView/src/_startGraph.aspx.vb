@@ -24,7 +24,7 @@ Public Class StartGraph
     ''' it.
     ''' </summary>
     Private Delegate Sub delValve(ByVal iTypeGraph As Integer, ByVal strDeviceID As String, _
-                          ByVal strUser As String, ByVal byvalstrUserGroup As String, _
+                          ByVal strUser As String, ByVal strUserGroup As String, _
                           ByVal strCSV As String, ByVal strSessionID As String)
 
     Private MyInvoke As delValve
@@ -86,8 +86,6 @@ Public Class StartGraph
     Private Sub sIniciar(ByVal iTypeGraph As Integer)
 
         Try
-            Dim percorre As String = Request.QueryString("Thread")
-
             DelegateCallback = New AsyncCallback(AddressOf fInvokeComplete)
             MyInvoke = New delValve(AddressOf fInvokeValve)
 
@@ -101,7 +99,7 @@ Public Class StartGraph
 
             MyInvoke.BeginInvoke(iTypeGraph, _
             CStr(Session("DeviceID")), CStr(Session("User")), CStr(Session("UserGroup")), _
-            CStr(Session("CSV")), Session.SessionID.ToString, _
+            CStr(Session("CSV")), Session.SessionID, _
             DelegateCallback, obj)
 
             System.Diagnostics.Debug.WriteLine("Begin Invoke Efetuado")
@@ -149,7 +147,7 @@ Public Class StartGraph
     ''' travel deviation, 6 trend, 7 as-found/as-left. Any other value runs nothing.
     ''' </summary>
     Private Sub fInvokeValve(ByVal iTypeGraph As Integer, ByVal strDeviceID As String, _
-                          ByVal strUser As String, ByVal byvalstrUserGroup As String, _
+                          ByVal strUser As String, ByVal strUserGroup As String, _
                           ByVal strCSV As String, ByVal strSessionID As String)
         Dim Graphs As cMakeGraph
 
@@ -168,37 +166,37 @@ Public Class StartGraph
 
             If iTypeGraph = 1 Then
                 Graphs.fCharacterization(CStr(Session("DeviceID")), delay,
-                                         Session.SessionID.ToString)
+                                         Session.SessionID)
             End If
 
             If iTypeGraph = 2 Then
                 Graphs.fStepResponse(CStr(Session("DeviceID")), delay,
-                                     Session.SessionID.ToString)
+                                     Session.SessionID)
             End If
 
             If iTypeGraph = 3 Then
                 Graphs.fValveSignature(CStr(Session("DeviceID")), delay,
-                                       Session.SessionID.ToString)
+                                       Session.SessionID)
             End If
 
             If iTypeGraph = 4 Then
                 Graphs.fHysteresis(CStr(Session("DeviceID")), delay,
-                                   Session.SessionID.ToString)
+                                   Session.SessionID)
             End If
 
             If iTypeGraph = 5 Then
                 Graphs.fTravelDeviation(CStr(Session("DeviceID")), delay,
-                                        Session.SessionID.ToString)
+                                        Session.SessionID)
             End If
 
             If iTypeGraph = 6 Then
                 Graphs.fTrend(CStr(Session("DeviceID")), delay,
-                              Session.SessionID.ToString)
+                              Session.SessionID)
             End If
 
             If iTypeGraph = 7 Then
                 Graphs.fAsFoundAsLeft(CStr(Session("DeviceID")), delay,
-                                      Session.SessionID.ToString)
+                                      Session.SessionID)
             End If
 
         Catch ex As Exception

@@ -43,13 +43,6 @@ Public Class cCommonDatabase
             ' Callers get a plain Exception carrying only the message text, not the original
             ' exception type.
             Throw New Exception(mEx.Message)
-        Finally
-            Dim da As System.Data.SqlClient.SqlDataAdapter = Nothing
-            Dim odr As System.Data.OleDb.OleDbDataReader = Nothing
-            Dim dt As System.Data.DataTable = Nothing
-            Dim cmd As System.Data.OleDb.OleDbCommand = Nothing
-            Dim i As Integer = Nothing
-
         End Try
     End Function
 

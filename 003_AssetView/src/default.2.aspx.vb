@@ -42,8 +42,8 @@ Public Class default2
 
         Response.Cache.SetNoServerCaching()
 
-        pathImage = Session.SessionID.ToString & ".gif"
-        pathFound = Session.SessionID.ToString & "found.gif"
+        pathImage = Session.SessionID & ".gif"
+        pathFound = Session.SessionID & "found.gif"
 
         ' deviceid, isHart and deviceTAG are stored as Nothing when absent.
         Session("DeviceID") = Request.QueryString("deviceid")

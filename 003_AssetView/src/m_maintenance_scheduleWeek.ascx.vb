@@ -62,8 +62,8 @@ Public Class m_maintenance_scheduleWeek
                 ' The request value is converted to Date under the current culture, then rewritten
                 ' as dd/MM/yyyy because ObterAgendaManutencao reads the box by position. Text that
                 ' is no date there leaves today's date.
-                Dim iDataInicial As Date = Request("DataInicial")
-                txtDataInicial.Text = iDataInicial.ToString("dd/MM/yyyy")
+                Dim DtInicial As Date = Request("DataInicial")
+                txtDataInicial.Text = DtInicial.ToString("dd/MM/yyyy")
             Else
                 txtDataInicial.Text = Now.ToString("dd/MM/yyyy")
             End If
@@ -105,8 +105,6 @@ Public Class m_maintenance_scheduleWeek
 
 
     Private Function LigarBotaoCalendario()
-        Dim oSB As New System.Text.StringBuilder
-        Dim nome As String
         Try
             'Ligar o botão de calendário aos campos.
             'Navega na hieraquia do formulário procurando pelo control txtDataInicial... etc.
@@ -134,7 +132,6 @@ Public Class m_maintenance_scheduleWeek
             Dim MesInicio As Integer
             Dim AnoInicio As Integer
             Dim DiaInicio As Integer
-            Dim DataFixa As Date
             Dim sFiltro1 As String
             Dim sFiltro2 As String
 
@@ -145,9 +142,7 @@ Public Class m_maintenance_scheduleWeek
             MesInicio = CInt(txtDataInicial.Text.Substring(3, 2))
             AnoInicio = CInt(txtDataInicial.Text.Substring(6, 4))
 
-            DataFixa = New Date(AnoInicio, MesInicio, DiaInicio)
-
-            Dim DataInicial As DateTime = DataFixa
+            Dim DataInicial As DateTime = New Date(AnoInicio, MesInicio, DiaInicio)
             ' Weekday is 1 on the system's first day of the week, so this steps back to that day.
             ' With Sunday first, a Wednesday (4) goes back 3 days.
             Dim NewDate As Date = DateAdd("d", -(Weekday(DataInicial, FirstDayOfWeek.System) - 1), DataInicial)
@@ -217,7 +212,6 @@ Public Class m_maintenance_scheduleWeek
     ''' </summary>
     Private Function AjustarDados(ByRef dsPesquisa As DataSet) As DataSet
         Dim StartTime As DateTime
-        Dim ds As New DataSet
         Try
             Dim iDiv As Integer = CInt(cboEscalaDivisao.SelectedValue)
 
@@ -338,7 +332,6 @@ Public Class m_maintenance_scheduleWeek
     ''' Fills only the keys missing from Session. Values already present are never overwritten.
     ''' </summary>
     Private Function ObterVariaveisSessao()
-        Dim nome As String
         Dim oConversor As clsConversorSessao
 
         Try
@@ -428,7 +421,7 @@ Public Class m_maintenance_scheduleWeek
             ' Split on a Char array cuts at every '^' and every '*' separately. "msg^*^trace"
             ' gives "msg", "", "", "trace", which is why the trace is read from index 3; fewer than
             ' four parts mean no trace.
-            oParametros = CType(MsgErro.Split(arrSeparador), String())
+            oParametros = MsgErro.Split(arrSeparador)
 
             If oParametros.Length > 3 Then
                 MensagemErro = oParametros(0)

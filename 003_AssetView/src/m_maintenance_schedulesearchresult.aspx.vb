@@ -280,7 +280,7 @@ Public Class m_maintenance_schedulesearchresult
 
 		Dim objDataSet As New DataSet
 		Dim objDataAdapter As New OleDbDataAdapter
-		Dim intQwtRecs As Int16
+		Dim intQtdRecs As Int16
 
 		Try
 
@@ -294,9 +294,9 @@ Public Class m_maintenance_schedulesearchresult
 			Else
 
 				'Preenchimento do DataSet com o Recordset retornado
-				intQwtRecs = objDataAdapter.Fill(objDataSet, o_RecordSet, "ADODB.RecordSet")
+				intQtdRecs = objDataAdapter.Fill(objDataSet, o_RecordSet, "ADODB.RecordSet")
 
-				If intQwtRecs > 0 Then
+				If intQtdRecs > 0 Then
 
 					'Retorno do DataSet preenchido com Recordset
 					Return objDataSet
@@ -442,7 +442,6 @@ Public Class m_maintenance_schedulesearchresult
 			' The results come from session, so paging filters the stored table without calling
 			' the schedule server again.
 			Ds = Session("AgendaManutencao")
-			Dim dt As DataTable = Ds.Tables(0).Clone()
 			Dim NumRows As Integer
 
             NumReg = 10
@@ -462,7 +461,7 @@ Public Class m_maintenance_schedulesearchresult
 			' A partial last page adds one page: 25 rows give 3 pages, and 20 rows give exactly 2.
 			If NumRows Mod NumReg > 0 Then
 
-				ucCrtlPaginacao.TotalPaginas = Fix(NumRows / NumReg) + 1
+				ucCrtlPaginacao.TotalPaginas = NumPags
 
 			Else
 
@@ -615,7 +614,6 @@ Public Class m_maintenance_schedulesearchresult
 	Private Function ObterVariaveisSessao()
 
 		Dim clsSessao As clsConversorSessao
-		Dim strLink As String
 
 		Try
 
@@ -660,10 +658,6 @@ Public Class m_maintenance_schedulesearchresult
 
 	Private Function FormatStrTag(ByVal Titulo As String) As String
 
-		Dim referencia
-
-		referencia = Titulo
-
 		' Tags longer than 8 characters are cut to 8 plus "...": "ABCDEFGHIJ" becomes
 		' "ABCDEFGH...". A tag of exactly 8 characters is kept whole.
 		If Titulo.Length > 8 Then
@@ -674,15 +668,11 @@ Public Class m_maintenance_schedulesearchresult
 
 		End If
 
-		FormatStrTag = referencia
+		FormatStrTag = Titulo
 
 	End Function
 
 	Public Function FormatStrTitle(ByVal Titulo As String) As String
-
-		Dim referencia
-
-		referencia = Titulo
 
 		' Titles longer than 60 characters are cut to 60 and followed by an image whose ALT holds
 		' the full encoded title.
@@ -694,7 +684,7 @@ Public Class m_maintenance_schedulesearchresult
 
 		End If
 
-		FormatStrTitle = Server.HtmlEncode(referencia)
+		FormatStrTitle = Server.HtmlEncode(Titulo)
 
 	End Function
 
